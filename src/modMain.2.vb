@@ -463,8 +463,8 @@ Partial Module modMain
 
 
         sourcePath = String.Empty
-        If Not IsDBNull(dr.Item("")) Then
-            sourcePath = Trim(dr.Item(""))
+        If Not IsDBNull(dr.Item("ImagePath")) Then
+            sourcePath = Trim(dr.Item("ImagePath"))
         End If
 
         ' Unlike book vault, no vault segment is appended here or to the folder list, so images go
@@ -543,13 +543,13 @@ Partial Module modMain
         destinationPath = cmdDest.ExecuteScalar & "\Images\"
 
         imageName = String.Empty
-        If Not IsDBNull(dr.Item("")) Then
-            imageName = Trim(dr.Item(""))
+        If Not IsDBNull(dr.Item("ImageFileName")) Then
+            imageName = Trim(dr.Item("ImageFileName"))
         End If
 
         imagePageNumber = 0
-        If Not IsDBNull(dr.Item("")) Then
-            imagePageNumber = CInt(Val(dr.Item("") & ""))
+        If Not IsDBNull(dr.Item("PageNumber")) Then
+            imagePageNumber = CInt(Val(dr.Item("PageNumber") & ""))
         End If
 
         destinationPath = destinationPath & relativePath

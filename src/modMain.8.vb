@@ -16,8 +16,7 @@ Module modMain
     ''' </summary>
     Private imageCopyMoveType As CopyOrMoveImage
     Private Const marriageLicenseNumberField As String = "LicenseNumber"
-    Private imageSourcePath As String
-    Private destinationPath As String
+    Private mWarning As Boolean
 
     ''' <summary>
     ''' Loads the bride rows, then the groom rows, for the license on the current source row. Each
