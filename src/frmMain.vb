@@ -14,7 +14,7 @@ Public Class frmMain
     Friend WithEvents chkConvVitalImages As New CheckBox With {.Text = "Convert vital images", .AutoSize = True}
     Friend WithEvents radAddDocs As New RadioButton With {.Text = "Add documents", .AutoSize = True, .Checked = True}
     Friend WithEvents radUpdateDocs As New RadioButton With {.Text = "Update documents", .AutoSize = True}
-    Friend WithEvents cboDepartments As New ComboBox With {.Width = 60}
+    Friend WithEvents cboDepartments As New ComboBox With {.Width = 110}
     Friend WithEvents lstLog As New ListBox With {.Dock = DockStyle.Fill, .IntegralHeight = False}
     Friend pnlButtons As New FlowLayoutPanel With {.Dock = DockStyle.Top, .AutoSize = True}
 
@@ -33,7 +33,7 @@ Public Class frmMain
         grpCopy.Controls.AddRange(New Control() {radCopy, radCopySkip, radMove})
         Dim grpDocs As New FlowLayoutPanel With {.AutoSize = True, .BorderStyle = BorderStyle.FixedSingle}
         grpDocs.Controls.AddRange(New Control() {radAddDocs, radUpdateDocs})
-        cboDepartments.Items.AddRange(New Object() {"1", "2"})
+        cboDepartments.Items.AddRange(New Object() {"Real Property", "Brands", "Birth", "Death", "Marriage"})
         pnlOptions.Controls.AddRange(New Control() {
             New Label With {.Text = "Source images:", .AutoSize = True, .Margin = New Padding(3, 6, 3, 3)},
             txtSrcImages, grpCopy, chkConvVitalImages, grpDocs,

@@ -59,11 +59,16 @@ Public Class TestDb
             con.Open()
             Using cmd As New OdbcCommand(sql, con), dr = cmd.ExecuteReader()
                 While dr.Read()
-                    result.Add(String.Join("|", Enumerable.Range(0, dr.FieldCount).Select(Function(i) Convert.ToString(dr.GetValue(i)))))
+                    result.Add(String.Join("|", Enumerable.Range(0, dr.FieldCount).Select(Function(i) Text(dr.GetValue(i)))))
                 End While
             End Using
         End Using
         Return result
+    End Function
+
+    Private Shared Function Text(ByVal value As Object) As String
+        If TypeOf value Is Date Then Return CDate(value).ToString("yyyy-MM-dd HH:mm:ss")
+        Return Convert.ToString(value, Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Public Shared Function Scalar(ByVal sql As String) As String
