@@ -18,7 +18,7 @@ Public Class TestDb
             File.WriteAllText(Path.Combine(export, files(i)), files(i + 1).Replace("|", vbCrLf))
         Next
         Run("create-destination.sh", Work & "/dest.db", Work & "/resources")
-        Run("load-export.sh", export, Work & "/source.db")
+        If files.Length > 0 Then Run("load-export.sh", export, Work & "/source.db")
         Dim main = Form
         main.CheckBoxCencel.Checked = False
         main.radAddDocs.Checked = True
