@@ -179,7 +179,8 @@ Public Module GlobalMethods
     ''' the table has none.
     ''' </summary>
     Public Function GetNewRecordID(ByVal con As SqlConnection, ByVal table As String) As Integer
-        Dim cmd As New SqlCommand("SELECT IDENT_CURRENT('" & table & "')", con)
+        Dim cmd As New SqlCommand("SELECT IDENT_CURRENT(@Table)", con)
+        cmd.Parameters.AddWithValue("@Table", table)
         Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
         cmd.Dispose()
         Return id

@@ -12,19 +12,11 @@ Namespace Global.System.Data.OleDb
 
     ''' <summary>Stand-in for OleDbConnection.</summary>
     Public Class OleDbConnection
-        Implements IDisposable
-
         Friend ReadOnly Inner As SqlConnection
 
         Public Sub New(ByVal connectionString As String)
             Inner = New SqlConnection(Regex.Replace(If(connectionString, String.Empty), "Provider\s*=[^;]*;?", "", RegexOptions.IgnoreCase))
         End Sub
-
-        Public ReadOnly Property State As ConnectionState
-            Get
-                Return Inner.State
-            End Get
-        End Property
 
         Public Sub Open()
             Inner.Open()
@@ -33,68 +25,64 @@ Namespace Global.System.Data.OleDb
         Public Sub Close()
             Inner.Close()
         End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Inner.Dispose()
-        End Sub
     End Class
 
     ''' <summary>Stand-in for OleDbCommand.</summary>
     Public Class OleDbCommand
-        Implements IDisposable
-
-        Private mConnection As OleDbConnection
         Friend ReadOnly Inner As New SqlCommand
 
-        Public Property Connection As OleDbConnection
-            Get
-                Return mConnection
-            End Get
+        Public WriteOnly Property Connection As OleDbConnection
             Set(ByVal value As OleDbConnection)
-                mConnection = value
-                Inner.Connection = If(value Is Nothing, Nothing, value.Inner)
+                Inner.Connection = value.Inner
             End Set
         End Property
 
-        Public Property CommandText As String
-            Get
-                Return Inner.CommandText
-            End Get
+        Public WriteOnly Property CommandText As String
             Set(ByVal value As String)
                 Inner.CommandText = value
             End Set
         End Property
 
         Public Function ExecuteReader() As OleDbDataReader
-            Return Inner.OpenReader(Function(c, r) New OleDbDataReader(c, r))
+            Return New OleDbDataReader(Inner.ExecuteReader())
         End Function
 
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Inner.Dispose()
+        Public Sub Dispose()
         End Sub
     End Class
 
     ''' <summary>Stand-in for OleDbDataReader: the SqlClient stand-in's reader under the OleDb name.</summary>
     Public Class OleDbDataReader
-        Inherits SqlDataReader
+        Private ReadOnly Inner As SqlDataReader
 
-        Friend Sub New(ByVal command As SqliteCommand, ByVal reader As SqliteDataReader)
-            MyBase.New(command, reader)
+        Friend Sub New(ByVal reader As SqlDataReader)
+            Inner = reader
+        End Sub
+
+        Public Function Read() As Boolean
+            Return Inner.Read()
+        End Function
+
+        Default Public ReadOnly Property Item(ByVal name As String) As Object
+            Get
+                Return Inner(name)
+            End Get
+        End Property
+
+        Public Sub Close()
+            Inner.Close()
         End Sub
     End Class
 
-    ''' <summary>Stand-in for OleDbDataAdapter.</summary>
+    ''' <summary>Stand-in for OleDbDataAdapter: fills a DataTable through Mono.Data.Sqlite's adapter.</summary>
     Public Class OleDbDataAdapter
-        Implements IDisposable
-
         Public Property SelectCommand As OleDbCommand
 
         Public Function Fill(ByVal dataTable As DataTable) As Integer
-            Return New SqlDataAdapter(SelectCommand.Inner).Fill(dataTable)
+            Using c As SqliteCommand = SelectCommand.Inner.CreateInner(), a As New SqliteDataAdapter(c)
+                Return a.Fill(dataTable)
+            End Using
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
 End Namespace
