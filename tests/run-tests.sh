@@ -4,5 +4,5 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 dotnet build tests/RenlaNia.Tests/RenlaNia.Tests.vbproj -v q -nologo
 export MONO_IOMAP=all RENLANIA_REPO="$PWD"
-xvfb-run -a mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe \
+timeout 900 xvfb-run -a mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe \
     tests/RenlaNia.Tests/bin/Debug/net48/RenlaNia.Tests.dll -parallel none "$@"
