@@ -347,18 +347,7 @@ Public Module GlobalMethods
     ''' parent. 0 when none.
     ''' </summary>
     Public Function GetBookVaultFolderID(ByVal con As SqlConnection, ByVal name As String, Optional ByVal parentID As Integer = 0) As Integer
-        Dim cmd As New SqlCommand
-        cmd.Connection = con
-        If parentID = 0 Then
-            cmd.CommandText = "SELECT MIN(ID) FROM BookVault WHERE Name = @Name AND (ParentID IS NULL OR ParentID = 0)"
-        Else
-            cmd.CommandText = "SELECT MIN(ID) FROM BookVault WHERE Name = @Name AND ParentID = @ParentID"
-            cmd.Parameters.AddWithValue("@ParentID", parentID)
-        End If
-        cmd.Parameters.AddWithValue("@Name", name)
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return GetFolderID(con, "BookVault", name, parentID)
     End Function
 
     ''' <summary>
@@ -366,15 +355,14 @@ Public Module GlobalMethods
     ''' that parent. 0 when none.
     ''' </summary>
     Public Function GetHistoricalFolderID(ByVal con As SqlConnection, ByVal name As String, Optional ByVal parentID As Integer = 0) As Integer
-        Dim cmd As New SqlCommand
-        cmd.Connection = con
-        If parentID = 0 Then
-            cmd.CommandText = "SELECT MIN(ID) FROM HistoricalIndexListings WHERE Name = @Name AND (ParentID IS NULL OR ParentID = 0)"
-        Else
-            cmd.CommandText = "SELECT MIN(ID) FROM HistoricalIndexListings WHERE Name = @Name AND ParentID = @ParentID"
-            cmd.Parameters.AddWithValue("@ParentID", parentID)
-        End If
+        Return GetFolderID(con, "HistoricalIndexListings", name, parentID)
+    End Function
+
+    Private Function GetFolderID(ByVal con As SqlConnection, ByVal table As String, ByVal name As String, ByVal parentID As Integer) As Integer
+        Dim cmd As New SqlCommand("SELECT MIN(ID) FROM " & table & " WHERE Name = @Name AND " & _
+                                  If(parentID = 0, "(ParentID IS NULL OR ParentID = 0)", "ParentID = @ParentID"), con)
         cmd.Parameters.AddWithValue("@Name", name)
+        cmd.Parameters.AddWithValue("@ParentID", parentID)
         Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
         cmd.Dispose()
         Return id
