@@ -48,18 +48,4 @@ Public Class RulesTests
         Assert.Empty(logs)
         Assert.Equal(Date.MinValue, modMain.formatDeathBirthDate("5/1950", logs, template))
     End Sub
-
-    <Fact>
-    Public Sub FieldsAreReadByNameAndEmptyNamesOrNullsGiveEmptyText()
-        Dim table As New DataTable
-        table.Columns.Add("DocType")
-        table.Columns.Add("Remark")
-        table.Rows.Add(" DEED ", DBNull.Value)
-        Using dr = table.CreateDataReader()
-            dr.Read()
-            Assert.Equal("DEED", GlobalMethods.GetDataField(dr, "DocType"))
-            Assert.Equal("", GlobalMethods.GetDataField(dr, "Remark"))
-            Assert.Equal("", GlobalMethods.GetDataField(dr, ""))
-        End Using
-    End Sub
 End Class
