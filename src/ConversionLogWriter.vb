@@ -37,11 +37,9 @@ Public Class ConversionLogWriter
     ''' </summary>
     Public Shared Sub LogException(ByVal docID As Integer, ByVal docNumber As String, ByVal section As GlobalMethods.ConversionSections, _
                                    ByVal comment As String, ByVal ex As Exception, ByVal eventType As GlobalMethods.EventType)
-        Dim entry As New ConversionLog With {.DocID = docID, .DocNumber = docNumber, .OriginalValue = String.Empty, .NewValue = String.Empty, _
-                                             .Exception = ex.Message, _
-                                             .InnerException = If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), _
-                                             .Comment = comment, .ConversionSection = section.ToString, .Type = eventType.ToString}
-        ConversionStorage.DataController.ConversionLogProvider.StoreConversionLogs(New List(Of ConversionLog) From {entry})
+        GlobalMethods.WriteConversionLog(docID, docNumber, String.Empty, String.Empty, ex.Message, _
+                                         If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), _
+                                         comment, section.ToString, eventType.ToString)
     End Sub
 
     ''' <summary>

@@ -159,15 +159,9 @@ Public Module GlobalMethods
     ''' for a newly converted one.
     ''' </summary>
     Public Sub InsertEventLogs(ByVal con As SqlConnection, ByVal docID As Integer, ByVal docNumber As String, ByVal source As EventSource, ByVal type As EventType)
-        Dim cmd As New SqlCommand("INSERT INTO EventLogs (DocID, DocNumber, EventSource, EventType, EventDateTime) " & _
-                                  "VALUES (@DocID, @DocNumber, @EventSource, @EventType, @EventDateTime)", con)
-        cmd.Parameters.AddWithValue("@DocID", docID)
-        cmd.Parameters.AddWithValue("@DocNumber", docNumber)
-        cmd.Parameters.AddWithValue("@EventSource", CInt(source))
-        cmd.Parameters.AddWithValue("@EventType", CInt(type))
-        cmd.Parameters.AddWithValue("@EventDateTime", Now)
-        cmd.ExecuteNonQuery()
-        cmd.Dispose()
+        Execute(con, "INSERT INTO EventLogs (DocID, DocNumber, EventSource, EventType, EventDateTime) " & _
+                     "VALUES (@DocID, @DocNumber, @EventSource, @EventType, @EventDateTime)", _
+                "@DocID", docID, "@DocNumber", docNumber, "@EventSource", CInt(source), "@EventType", CInt(type), "@EventDateTime", Now)
     End Sub
 
 #End Region
@@ -179,85 +173,48 @@ Public Module GlobalMethods
     ''' the table has none.
     ''' </summary>
     Public Function GetNewRecordID(ByVal con As SqlConnection, ByVal table As String) As Integer
-        Dim cmd As New SqlCommand("SELECT IDENT_CURRENT(@Table)", con)
-        cmd.Parameters.AddWithValue("@Table", table)
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT IDENT_CURRENT(@Table)", "@Table", table)
     End Function
 
     ''' <summary>
     ''' Finds a department by its name ("Birth", "Brands" ...) or its code ("OPR"); 0 when none.
     ''' </summary>
     Public Function GetDepartmentID(ByVal con As SqlConnection, ByVal department As String) As Integer
-        Dim cmd As New SqlCommand("SELECT MIN(ID) FROM Departments WHERE Name = @Department OR Code = @Department", con)
-        cmd.Parameters.AddWithValue("@Department", department)
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT MIN(ID) FROM Departments WHERE Name = @Department OR Code = @Department", "@Department", department)
     End Function
 
     ''' <summary>
     ''' Returns the department's name, which is also its folder under Images; "" when none.
     ''' </summary>
     Public Function GetDeptName(ByVal con As SqlConnection, ByVal departmentID As Integer) As String
-        Dim cmd As New SqlCommand("SELECT Name FROM Departments WHERE ID = @ID", con)
-        cmd.Parameters.AddWithValue("@ID", departmentID)
-        Dim name As String = cmd.ExecuteScalar & ""
-        cmd.Dispose()
-        Return name
+        Return LookupText(con, "SELECT Name FROM Departments WHERE ID = @ID", "@ID", departmentID)
     End Function
 
     Public Function GetInstID(ByVal con As SqlConnection, ByVal instrumentName As String) As Integer
-        Dim cmd As New SqlCommand("SELECT MIN(ID) FROM Instruments WHERE InstrumentName = @Name", con)
-        cmd.Parameters.AddWithValue("@Name", instrumentName & "")
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT MIN(ID) FROM Instruments WHERE InstrumentName = @Name", "@Name", instrumentName & "")
     End Function
 
     Public Function GetInstIDByCode(ByVal con As SqlConnection, ByVal instrumentCode As String) As Integer
-        Dim cmd As New SqlCommand("SELECT MIN(ID) FROM Instruments WHERE Code = @Code", con)
-        cmd.Parameters.AddWithValue("@Code", instrumentCode & "")
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT MIN(ID) FROM Instruments WHERE Code = @Code", "@Code", instrumentCode & "")
     End Function
 
     Public Function GetCustomerIDByCode(ByVal con As SqlConnection, ByVal customerCode As String) As Integer
-        Dim cmd As New SqlCommand("SELECT MIN(ID) FROM Customers WHERE ExternalID = @Code", con)
-        cmd.Parameters.AddWithValue("@Code", customerCode)
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT MIN(ID) FROM Customers WHERE ExternalID = @Code", "@Code", customerCode)
     End Function
 
     ''' <summary>
     ''' Finds a state by its two-letter code or its name; 0 when none.
     ''' </summary>
     Public Function GetStateID(ByVal con As SqlConnection, ByVal state As String) As Integer
-        Dim cmd As New SqlCommand("SELECT MIN(ID) FROM States WHERE Code = @State OR Name = @State", con)
-        cmd.Parameters.AddWithValue("@State", state & "")
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT MIN(ID) FROM States WHERE Code = @State OR Name = @State", "@State", state & "")
     End Function
 
     Public Function GetCustomeFieldGroupID(ByVal con As SqlConnection, ByVal groupName As String) As Integer
-        Dim cmd As New SqlCommand("SELECT MIN(ID) FROM CustomFieldGroups WHERE Name = @Name", con)
-        cmd.Parameters.AddWithValue("@Name", groupName)
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT MIN(ID) FROM CustomFieldGroups WHERE Name = @Name", "@Name", groupName)
     End Function
 
     Public Function GetCustomFieldID(ByVal con As SqlConnection, ByVal groupID As Integer, ByVal fieldName As String) As Integer
-        Dim cmd As New SqlCommand("SELECT MIN(ID) FROM CustomFields WHERE GroupID = @GroupID AND Name = @Name", con)
-        cmd.Parameters.AddWithValue("@GroupID", groupID)
-        cmd.Parameters.AddWithValue("@Name", fieldName)
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT MIN(ID) FROM CustomFields WHERE GroupID = @GroupID AND Name = @Name", "@GroupID", groupID, "@Name", fieldName)
     End Function
 
     ''' <summary>
@@ -265,56 +222,35 @@ Public Module GlobalMethods
     ''' conversion key; 0 when the link has none.
     ''' </summary>
     Public Function GetKeyId(ByVal con As SqlConnection, ByVal imageLink As String) As Integer
-        Dim cmd As New SqlCommand("SELECT MAX(DocID) FROM ConversionKeys WHERE DocumentID = @ImageLink", con)
-        cmd.Parameters.AddWithValue("@ImageLink", imageLink & "")
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT MAX(DocID) FROM ConversionKeys WHERE DocumentID = @ImageLink", "@ImageLink", imageLink & "")
     End Function
 
     ''' <summary>
     ''' Returns the number of the document with this id in the department; "" when none.
     ''' </summary>
     Public Function GetDocNumber(ByVal con As SqlConnection, ByVal docID As Integer, ByVal departmentID As Integer) As String
-        Dim cmd As New SqlCommand("SELECT DocNumber FROM Documents WHERE ID = @ID AND DepartmentID = @DepartmentID", con)
-        cmd.Parameters.AddWithValue("@ID", docID)
-        cmd.Parameters.AddWithValue("@DepartmentID", departmentID)
-        Dim docNumber As String = cmd.ExecuteScalar & ""
-        cmd.Dispose()
-        Return docNumber
+        Return LookupText(con, "SELECT DocNumber FROM Documents WHERE ID = @ID AND DepartmentID = @DepartmentID", "@ID", docID, "@DepartmentID", departmentID)
     End Function
 
     ''' <summary>
     ''' Returns the id of the document with this number in the department; 0 when none.
     ''' </summary>
     Public Function GetDocID(ByVal con As SqlConnection, ByVal docNumber As String, ByVal departmentID As Integer) As Integer
-        Dim cmd As New SqlCommand("SELECT MAX(ID) FROM Documents WHERE DocNumber = @DocNumber AND DepartmentID = @DepartmentID", con)
-        cmd.Parameters.AddWithValue("@DocNumber", docNumber)
-        cmd.Parameters.AddWithValue("@DepartmentID", departmentID)
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT MAX(ID) FROM Documents WHERE DocNumber = @DocNumber AND DepartmentID = @DepartmentID", "@DocNumber", docNumber, "@DepartmentID", departmentID)
     End Function
 
     ''' <summary>
     ''' Returns the id of the document's instrument row; 0 when none.
     ''' </summary>
     Public Function GetDocInstrumentID(ByVal con As SqlConnection, ByVal docID As Integer) As Integer
-        Dim cmd As New SqlCommand("SELECT MAX(ID) FROM DocumentInstruments WHERE DocumentId = @DocumentId", con)
-        cmd.Parameters.AddWithValue("@DocumentId", docID)
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT MAX(ID) FROM DocumentInstruments WHERE DocumentId = @DocumentId", "@DocumentId", docID)
     End Function
 
     ''' <summary>
     ''' Returns the document's recording date and time; Date.MinValue when it has none.
     ''' </summary>
     Public Function GetRecordDate(ByVal con As SqlConnection, ByVal docID As Integer) As Date
-        Dim cmd As New SqlCommand("SELECT RecordDateTime FROM Documents WHERE ID = @ID", con)
-        cmd.Parameters.AddWithValue("@ID", docID)
-        Dim value As Object = cmd.ExecuteScalar
-        cmd.Dispose()
+        Dim value As Object = QueryValue(con, "SELECT RecordDateTime FROM Documents WHERE ID = @ID", "@ID", docID)
         If value Is Nothing OrElse IsDBNull(value) Then Return Date.MinValue
         Return CDate(value)
     End Function
@@ -323,23 +259,14 @@ Public Module GlobalMethods
     ''' Returns the highest sort order among the document's parties of this type; 0 when none.
     ''' </summary>
     Public Function GetPartySort(ByVal con As SqlConnection, ByVal docID As Integer, ByVal partyType As PartiesValidator.PartyType) As Integer
-        Dim cmd As New SqlCommand("SELECT MAX(SortOrder) FROM Parties WHERE DocumentID = @DocumentID AND PartyType = @PartyType", con)
-        cmd.Parameters.AddWithValue("@DocumentID", docID)
-        cmd.Parameters.AddWithValue("@PartyType", CInt(partyType))
-        Dim sort As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return sort
+        Return LookupNumber(con, "SELECT MAX(SortOrder) FROM Parties WHERE DocumentID = @DocumentID AND PartyType = @PartyType", "@DocumentID", docID, "@PartyType", CInt(partyType))
     End Function
 
     ''' <summary>
     ''' Returns the highest sort order among the document's legals; 0 when none.
     ''' </summary>
     Public Function getLegalSort(ByVal con As SqlConnection, ByVal docID As Integer) As Integer
-        Dim cmd As New SqlCommand("SELECT MAX(LegalSort) FROM Legals WHERE DocID = @DocID", con)
-        cmd.Parameters.AddWithValue("@DocID", docID)
-        Dim sort As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return sort
+        Return LookupNumber(con, "SELECT MAX(LegalSort) FROM Legals WHERE DocID = @DocID", "@DocID", docID)
     End Function
 
     ''' <summary>
@@ -359,13 +286,8 @@ Public Module GlobalMethods
     End Function
 
     Private Function GetFolderID(ByVal con As SqlConnection, ByVal table As String, ByVal name As String, ByVal parentID As Integer) As Integer
-        Dim cmd As New SqlCommand("SELECT MIN(ID) FROM " & table & " WHERE Name = @Name AND " & _
-                                  If(parentID = 0, "(ParentID IS NULL OR ParentID = 0)", "ParentID = @ParentID"), con)
-        cmd.Parameters.AddWithValue("@Name", name)
-        cmd.Parameters.AddWithValue("@ParentID", parentID)
-        Dim id As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return id
+        Return LookupNumber(con, "SELECT MIN(ID) FROM " & table & " WHERE Name = @Name AND " & _
+                            If(parentID = 0, "(ParentID IS NULL OR ParentID = 0)", "ParentID = @ParentID"), "@Name", name, "@ParentID", parentID)
     End Function
 
 #End Region
@@ -376,31 +298,18 @@ Public Module GlobalMethods
     ''' True when an image row is already registered for this document and page.
     ''' </summary>
     Public Function ImageExists(ByVal con As SqlConnection, ByVal docID As Integer, ByVal pageNumber As Integer) As Boolean
-        Dim cmd As New SqlCommand("SELECT COUNT(*) FROM Images WHERE DocID = @DocID AND PageNumber = @PageNumber", con)
-        cmd.Parameters.AddWithValue("@DocID", docID)
-        cmd.Parameters.AddWithValue("@PageNumber", pageNumber)
-        Dim count As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return count > 0
+        Return LookupNumber(con, "SELECT COUNT(*) FROM Images WHERE DocID = @DocID AND PageNumber = @PageNumber", "@DocID", docID, "@PageNumber", pageNumber) > 0
     End Function
 
     ''' <summary>
     ''' Returns the number of pages registered for the document, one Images row per page.
     ''' </summary>
     Public Function GetDocPages(ByVal con As SqlConnection, ByVal docID As Integer) As Integer
-        Dim cmd As New SqlCommand("SELECT COUNT(*) FROM Images WHERE DocID = @DocID", con)
-        cmd.Parameters.AddWithValue("@DocID", docID)
-        Dim count As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return count
+        Return LookupNumber(con, "SELECT COUNT(*) FROM Images WHERE DocID = @DocID", "@DocID", docID)
     End Function
 
     Public Sub UpdateDocPages(ByVal con As SqlConnection, ByVal docID As Integer, ByVal pages As Integer)
-        Dim cmd As New SqlCommand("UPDATE Documents SET Pages = @Pages WHERE ID = @ID", con)
-        cmd.Parameters.AddWithValue("@Pages", pages)
-        cmd.Parameters.AddWithValue("@ID", docID)
-        cmd.ExecuteNonQuery()
-        cmd.Dispose()
+        Execute(con, "UPDATE Documents SET Pages = @Pages WHERE ID = @ID", "@Pages", pages, "@ID", docID)
     End Sub
 
     ''' <summary>
@@ -497,10 +406,7 @@ Public Module GlobalMethods
     ''' Returns how many receipts are stored; the caller numbers the next one from it.
     ''' </summary>
     Public Function GetReceiptCount(ByVal con As SqlConnection) As Integer
-        Dim cmd As New SqlCommand("SELECT COUNT(*) FROM Receipts", con)
-        Dim count As Integer = CInt(Val(cmd.ExecuteScalar & ""))
-        cmd.Dispose()
-        Return count
+        Return LookupNumber(con, "SELECT COUNT(*) FROM Receipts")
     End Function
 
     ''' <summary>
@@ -509,52 +415,63 @@ Public Module GlobalMethods
     ''' </summary>
     Public Sub InsertFees(ByVal con As SqlConnection, ByVal receiptID As Integer, ByVal docID As Integer, ByVal instrumentID As Integer, _
                           ByVal departmentID As Integer, ByVal amount As Decimal)
-        Dim cmd As New SqlCommand("INSERT INTO Fees (ReceiptID, DocID, InstrumentID, DepartmentID, Amount) " & _
-                                  "VALUES (@ReceiptID, @DocID, @InstrumentID, @DepartmentID, @Amount)", con)
-        cmd.Parameters.AddWithValue("@ReceiptID", receiptID)
-        cmd.Parameters.AddWithValue("@DocID", docID)
-        cmd.Parameters.AddWithValue("@InstrumentID", instrumentID)
-        cmd.Parameters.AddWithValue("@DepartmentID", departmentID)
-        cmd.Parameters.AddWithValue("@Amount", amount)
-        cmd.ExecuteNonQuery()
-
-        cmd.CommandText = "INSERT INTO ReceiptItems (ReceiptID, DocID, InstrumentID, DepartmentID, Amount) " & _
-                          "VALUES (@ReceiptID, @DocID, @InstrumentID, @DepartmentID, @Amount)"
-        cmd.ExecuteNonQuery()
-
-        cmd.Parameters.Clear()
-        cmd.CommandText = "INSERT INTO Transactions (ReceiptID, DocID, Amount, TransactionDateTime) " & _
-                          "VALUES (@ReceiptID, @DocID, @Amount, @TransactionDateTime)"
-        cmd.Parameters.AddWithValue("@ReceiptID", receiptID)
-        cmd.Parameters.AddWithValue("@DocID", docID)
-        cmd.Parameters.AddWithValue("@Amount", amount)
-        cmd.Parameters.AddWithValue("@TransactionDateTime", Now)
-        cmd.ExecuteNonQuery()
-        cmd.Dispose()
+        For Each table As String In {"Fees", "ReceiptItems"}
+            Execute(con, "INSERT INTO " & table & " (ReceiptID, DocID, InstrumentID, DepartmentID, Amount) " & _
+                         "VALUES (@ReceiptID, @DocID, @InstrumentID, @DepartmentID, @Amount)", _
+                    "@ReceiptID", receiptID, "@DocID", docID, "@InstrumentID", instrumentID, "@DepartmentID", departmentID, "@Amount", amount)
+        Next
+        Execute(con, "INSERT INTO Transactions (ReceiptID, DocID, Amount, TransactionDateTime) VALUES (@ReceiptID, @DocID, @Amount, @TransactionDateTime)", _
+                "@ReceiptID", receiptID, "@DocID", docID, "@Amount", amount, "@TransactionDateTime", Now)
     End Sub
 
     ''' <summary>
     ''' Sets the converted instrument and total fee on the document's items of its receipt.
     ''' </summary>
     Public Sub UpdateConvertedReceiptItems(ByVal con As SqlConnection, ByVal docID As Integer, ByVal receiptID As Integer, ByVal instrumentID As Integer, ByVal amount As Decimal)
-        Dim cmd As New SqlCommand("UPDATE ReceiptItems SET InstrumentID = @InstrumentID, Amount = @Amount " & _
-                                  "WHERE ReceiptID = @ReceiptID AND DocID = @DocID", con)
-        cmd.Parameters.AddWithValue("@InstrumentID", instrumentID)
-        cmd.Parameters.AddWithValue("@Amount", amount)
-        cmd.Parameters.AddWithValue("@ReceiptID", receiptID)
-        cmd.Parameters.AddWithValue("@DocID", docID)
-        cmd.ExecuteNonQuery()
-        cmd.Dispose()
+        Execute(con, "UPDATE ReceiptItems SET InstrumentID = @InstrumentID, Amount = @Amount WHERE ReceiptID = @ReceiptID AND DocID = @DocID", _
+                "@InstrumentID", instrumentID, "@Amount", amount, "@ReceiptID", receiptID, "@DocID", docID)
     End Sub
 
     ''' <summary>
     ''' Sets the converted total fee on the document's transactions of its receipt.
     ''' </summary>
     Public Sub UpdateConvertedTransactions(ByVal con As SqlConnection, ByVal docID As Integer, ByVal receiptID As Integer, ByVal amount As Decimal)
-        Dim cmd As New SqlCommand("UPDATE Transactions SET Amount = @Amount WHERE ReceiptID = @ReceiptID AND DocID = @DocID", con)
-        cmd.Parameters.AddWithValue("@Amount", amount)
-        cmd.Parameters.AddWithValue("@ReceiptID", receiptID)
-        cmd.Parameters.AddWithValue("@DocID", docID)
+        Execute(con, "UPDATE Transactions SET Amount = @Amount WHERE ReceiptID = @ReceiptID AND DocID = @DocID", "@Amount", amount, "@ReceiptID", receiptID, "@DocID", docID)
+    End Sub
+
+#End Region
+
+#Region " Queries "
+
+    ''' <summary>
+    ''' Runs a query with its parameters (name, value, name, value ...) and returns the first column
+    ''' of the first row: Nothing when there is no row, DBNull for NULL.
+    ''' </summary>
+    Private Function QueryValue(ByVal con As SqlConnection, ByVal sql As String, ByVal ParamArray nameValuePairs() As Object) As Object
+        Dim cmd As New SqlCommand(sql, con)
+        For i As Integer = 0 To nameValuePairs.Length - 1 Step 2
+            cmd.Parameters.AddWithValue(nameValuePairs(i), nameValuePairs(i + 1))
+        Next
+        QueryValue = cmd.ExecuteScalar
+        cmd.Dispose()
+    End Function
+
+    ''' <summary>The query's number; 0 when there is no row or it is NULL.</summary>
+    Private Function LookupNumber(ByVal con As SqlConnection, ByVal sql As String, ByVal ParamArray nameValuePairs() As Object) As Integer
+        Return CInt(Val(QueryValue(con, sql, nameValuePairs) & ""))
+    End Function
+
+    ''' <summary>The query's text; "" when there is no row or it is NULL.</summary>
+    Private Function LookupText(ByVal con As SqlConnection, ByVal sql As String, ByVal ParamArray nameValuePairs() As Object) As String
+        Return QueryValue(con, sql, nameValuePairs) & ""
+    End Function
+
+    ''' <summary>Runs an INSERT or UPDATE with its parameters (name, value, name, value ...).</summary>
+    Private Sub Execute(ByVal con As SqlConnection, ByVal sql As String, ByVal ParamArray nameValuePairs() As Object)
+        Dim cmd As New SqlCommand(sql, con)
+        For i As Integer = 0 To nameValuePairs.Length - 1 Step 2
+            cmd.Parameters.AddWithValue(nameValuePairs(i), nameValuePairs(i + 1))
+        Next
         cmd.ExecuteNonQuery()
         cmd.Dispose()
     End Sub
