@@ -99,8 +99,7 @@ Public Class DocumentsValidator
                 ' The default is parsed with the same exact format as the input. A default that
                 ' does not match throws ArgumentOutOfRangeException, and no log entry is written.
                 Try
-                    dtRecDate = DateTime.ParseExact(defaultDate, sDateFormat, System.Globalization.CultureInfo.InvariantCulture)
-                    dtRecordDateTime = dtRecDate
+                    dtRecordDateTime = DateTime.ParseExact(defaultDate, sDateFormat, System.Globalization.CultureInfo.InvariantCulture)
                 Catch ex As Exception
                     Throw New ArgumentOutOfRangeException("RecordDateTime", "Invalid recording date and time")
                 End Try

@@ -126,7 +126,7 @@ Public Class MarriageLicensesValidator
     Public Sub setMarrigeDate(ByVal inputMarriageDate As Date, ByVal sDateFormat As String, ByVal defaultDate As String, ByVal logMessage As Boolean, Optional ByRef logs As List(Of ConversionLog) = Nothing, Optional ByVal logTemplate As ConversionLog = Nothing)
         If Not IsNothing(inputMarriageDate) Then
             If Not (IsDate(inputMarriageDate) AndAlso inputMarriageDate >= "1/1/1753") Then
-                Dim e As New ArgumentOutOfRangeException("Pre 1/1/1753 Date Value: Marriage Date is invalid or before 1/1/1753", "sourceText")
+                Dim e As New ArgumentOutOfRangeException("sourceText", "Pre 1/1/1753 Date Value: Marriage Date is invalid or before 1/1/1753")
                 ' defaultDate is passed as both the source and the stored value in the log entry.
                 ' The marriage date itself is not set to that value.
                 logs.Add(CreateLogEntry(logTemplate, "Pre 1/1/1753 Date Value", e, defaultDate, defaultDate, EventType.Invalid_Entry))
@@ -298,7 +298,7 @@ Public Class MarriageLicensesValidator
     Public Sub setIssueDate(ByVal IssueDate As Date, ByVal sDateFormat As String, ByVal defaultDate As String, ByVal logMessage As Boolean, Optional ByRef logs As List(Of ConversionLog) = Nothing, Optional ByVal logTemplate As ConversionLog = Nothing)
         If Not IsNothing(IssueDate) Then
             If Not (IsDate(IssueDate) AndAlso IssueDate >= "1/1/1753") Then
-                Dim e As New ArgumentOutOfRangeException("Pre 1/1/1753 Date Value: Issue Date is invalid or before 1/1/1753", "sourceText")
+                Dim e As New ArgumentOutOfRangeException("sourceText", "Pre 1/1/1753 Date Value: Issue Date is invalid or before 1/1/1753")
                 logs.Add(CreateLogEntry(logTemplate, "Pre 1/1/1753 Date Value", e, defaultDate, defaultDate, EventType.Invalid_Entry))
             Else
                 dtIssueDate = IssueDate

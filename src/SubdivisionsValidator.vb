@@ -77,7 +77,7 @@ Public Class SubdivisionsValidator
                                .NewValue = sSubdivisionName
                             })
             Else
-                Throw New ArgumentException("Subdivision Name value is longer than 70 characters", SubdivisionName)
+                Throw New ArgumentException("Subdivision Name value is longer than 70 characters", "SubdivisionName")
             End If
         Else
             sSubdivisionName = SubdivisionName
@@ -106,7 +106,7 @@ Public Class SubdivisionsValidator
                                .NewValue = sSubCode
                             })
             Else
-                Throw New ArgumentException("Subdivision Code value is longer than 10 characters", SubdivisionCode)
+                Throw New ArgumentException("Subdivision Code value is longer than 10 characters", "SubdivisionCode")
             End If
         Else
             sSubCode = SubdivisionCode
@@ -137,7 +137,7 @@ Public Class SubdivisionsValidator
             Else
                 ' The description throws ArgumentOutOfRangeException, while name and code throw
                 ' ArgumentException, so handlers must catch accordingly.
-                Throw New ArgumentOutOfRangeException("Subdivision Description value is longer than 50 characters", SubdivisionDescription)
+                Throw New ArgumentOutOfRangeException("SubdivisionDescription", "Subdivision Description value is longer than 50 characters")
             End If
         Else
             sDescription = SubdivisionDescription

@@ -8,8 +8,8 @@ Public Class ValidatorUtilities
     ''' </summary>
     Public Shared Function checkStringForLengthError(ByVal value As String, ByVal fieldName As String, ByVal fieldLimit As Integer, ByVal logMessage As Boolean, Optional ByRef logs As List(Of ConversionLog) = Nothing, Optional ByVal logTemplate As ConversionLog = Nothing) As String
         'default case: we're not even allowed to log messages any potential errors
-        checkStringForLengthError = Cleaner.cleanText(value, logs, logTemplate)
-        ' The limit is measured on value as passed, not on the cleaned text.
+        value = Cleaner.cleanText(value, logs, logTemplate)
+        ' The limit is measured on the cleaned text, which is also what is cut and returned.
         If value.Length > fieldLimit Then
             'slightly less default: we're allowed to log but we haven't been given anything wherein to log
             If logMessage And logs IsNot Nothing And logTemplate IsNot Nothing Then

@@ -78,7 +78,7 @@ Partial Module modMain
 
             debitCustomer = GlobalMethods.GetDataField(dr, "DebitCustomer")
             debitCustomer = Cleaner.cleanText(debitCustomer, logs, New ConversionLog With {.ConversionSection = GlobalMethods.ConversionSections.Customers.ToString})
-            validator.setDebit(False)
+            validator.setDebit(CBool(debitCustomer))
 
             externalID = GlobalMethods.GetDataField(dr, "CustomerCode")
             externalID = Cleaner.cleanText(externalID, logs, New ConversionLog With {.ConversionSection = GlobalMethods.ConversionSections.Customers.ToString})
@@ -279,10 +279,10 @@ Partial Module modMain
                     bvListing = validator.Validate()
                     If Not IsNothing(bvListing) Then
                         DataController.BookVaultListing.StoreBookVaultListing(bvListing)
+                        ' The ID of the folder just stored is read back from the destination so the
+                        ' next segment can use it as its parent.
+                        existingFolderID = GlobalMethods.GetNewRecordID(conDest, "BookVault")
                     End If
-                    ' The ID of the folder just stored is read back from the destination so the
-                    ' next segment can use it as its parent.
-                    existingFolderID = GlobalMethods.GetNewRecordID(conDest, "BookVault")
                 End If
             Else
                 parentFolderID = existingFolderID
@@ -296,8 +296,11 @@ Partial Module modMain
                     bvListing = validator.Validate
                     If Not IsNothing(bvListing) Then
                         DataController.BookVaultListing.StoreBookVaultListing(bvListing)
+                        existingFolderID = GlobalMethods.GetNewRecordID(conDest, "BookVault")
+                    Else
+                        ' A segment that names no folder (an empty one) adds no level.
+                        existingFolderID = parentFolderID
                     End If
-                    existingFolderID = GlobalMethods.GetNewRecordID(conDest, "BookVault")
                 End If
             End If
         Next
@@ -502,8 +505,8 @@ Partial Module modMain
                     hiListing = validator.Validate()
                     If Not IsNothing(hiListing) Then
                         DataController.HistoricalIndexListings.StoreHistoricalIndexListing(hiListing)
+                        existingFolderID = GlobalMethods.GetNewRecordID(conDest, "HistoricalIndexListings")
                     End If
-                    existingFolderID = GlobalMethods.GetNewRecordID(conDest, "HistoricalIndexListings")
                 End If
             Else
                 parentFolderID = existingFolderID
@@ -515,8 +518,10 @@ Partial Module modMain
                     hiListing = validator.Validate
                     If Not IsNothing(hiListing) Then
                         DataController.HistoricalIndexListings.StoreHistoricalIndexListing(hiListing)
+                        existingFolderID = GlobalMethods.GetNewRecordID(conDest, "HistoricalIndexListings")
+                    Else
+                        existingFolderID = parentFolderID
                     End If
-                    existingFolderID = GlobalMethods.GetNewRecordID(conDest, "HistoricalIndexListings")
                 End If
             End If
         Next
@@ -555,7 +560,8 @@ Partial Module modMain
         destinationPath = destinationPath & relativePath
         If Not Directory.Exists(destinationPath) Then Directory.CreateDirectory(destinationPath)
 
-        If System.IO.File.Exists(sourceFullName & sourcePath & imageName) Then
+        ' An image whose path names no folder has no listing to be recorded under, and is skipped.
+        If existingFolderID > 0 AndAlso System.IO.File.Exists(sourceFullName & sourcePath & imageName) Then
             GlobalMethods.StoreHistoricalIndexImage(sourceFullName & sourcePath & imageName, destinationPath & "\" & fileNum, thisBatchCopyType)
             imageValidator.setIndexListingID(existingFolderID)
             imageValidator.setFileName(fileNum)

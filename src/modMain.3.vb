@@ -122,7 +122,7 @@ Partial Module modMain
             ' Book, volume and page letter are only set when a volume or a page is present.
             If Not String.IsNullOrEmpty(vol) Or Not String.IsNullOrEmpty(page) Then
                 docValidator.setBook(book, logs, currentDoc)
-                docValidator.setVolume(GlobalMethods.GetDataField(odbcDataReader, docVolField), logs, currentDoc)
+                docValidator.setVolume(vol, logs, currentDoc)
 
                 pageLetter = GlobalMethods.GetDataField(odbcDataReader, docPageLetterField)
 
@@ -397,9 +397,10 @@ Partial Module modMain
                             .Exception = nameNote,
                             .InnerException = String.Empty,
                             .Comment = "Birth Name Issue",
-                            .ConversionSection = ConversionSections.Marriage.ToString,
+                            .ConversionSection = ConversionSections.Birth.ToString,
                             .Type = EventType.Invalid_Entry.ToString
                         }
+                        logs.Add(nameNoteLog)
 
                     End If
 

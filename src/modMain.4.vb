@@ -86,7 +86,7 @@ Partial Module modMain
             ' Book, volume and page are set only when a volume or a page is present.
             If Not String.IsNullOrEmpty(docVol) Or Not String.IsNullOrEmpty(docPage) Then
                 documentValidator.setBook(docBook, logs, conLog)
-                documentValidator.setVolume(GetDataField(odbcDataReader, docVolField), logs, conLog)
+                documentValidator.setVolume(docVol, logs, conLog)
                 docPageLetter = GetDataField(odbcDataReader, docPageLetterField)
                 If String.IsNullOrEmpty(docPageLetter) Then
                     documentValidator.setPage(docPage, logs, conLog)
@@ -637,6 +637,8 @@ Partial Module modMain
             l.Type = EventType.Exception.ToString
             logs.Add(l)
         End Try
+        command.Dispose()
+        sqlCommand.Dispose()
 
         'Event Logging
         If logs.Any Then

@@ -61,7 +61,7 @@ Partial Module modMain
             Dim RecordTime As String = GetDataField(odbcDataReader, recordTimeField)
             ' Date and time are joined with a space to match DATE_TIME_FORMAT, e.g. "20030415" and
             ' "1432" give "20030415 1432".
-            Dim dTempRecordTime As Date = ParseDateTime(RecordDate & " " & RecordTime, DATE_TIME_FORMAT, "RecordingDateTime""DeathDate", True, Nothing, logs, d)
+            Dim dTempRecordTime As Date = ParseDateTime(RecordDate & " " & RecordTime, DATE_TIME_FORMAT, "RecordingDateTime", True, Nothing, logs, d)
             docValidator.setRecordingDateTime(dTempRecordTime, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, d)
 
             Dim dTempDocDate As Date

@@ -216,6 +216,8 @@ Partial Module modMain
          returnData.Add(docImageLink, data)
          myStatus.UpdateStatus("Loading " & dataType, False)
       End While
+      rows.Close()
+      cmd.Dispose()
       Return returnData
    End Function
 
@@ -301,6 +303,8 @@ Partial Module modMain
          End If
          returnData.Add(lastDocID, data)
       End If
+      rows.Close()
+      cmd.Dispose()
       Return returnData
    End Function
 
@@ -392,7 +396,7 @@ Partial Module modMain
                father = partyName
             Else
                If mother.Equals("") Then
-                  mother = father
+                  mother = partyName
                Else
                   father = partyName
                End If
@@ -418,6 +422,8 @@ Partial Module modMain
          End If
          returnData.Add(lastDocID, data)
       End If
+      rows.Close()
+      cmd.Dispose()
       Return returnData
    End Function
 
@@ -472,6 +478,8 @@ Partial Module modMain
          myStatus.UpdateStatus("Loading " & dataType, False)
       End While
 
+      rows.Close()
+      cmd.Dispose()
       Return returnData
    End Function
 
@@ -513,24 +521,24 @@ Partial Module modMain
          Dim docImageLink As String = GetDataField(rows, docImageLinkField)
          Dim data As New Dictionary(Of String, String)
 
+         ' Rows of one link share one entry, in whatever order they come.
+         If returnData.ContainsKey(docImageLink) Then data = returnData.Item(docImageLink)
          If partyType.Equals("D") Then
-            data.Add(deathDeceasedName, partyName)
             Try
                ' A repeated "D" row for a link fails the Add and is caught. The first deceased
-               ' name stays and the later one is dropped.
-               returnData.Add(docImageLink, data)
+               ' name stays and the later one goes to the entry's error text.
+               data.Add(deathDeceasedName, partyName)
+               returnData.Item(docImageLink) = data
             Catch ex As Exception
-               errorMessage = "Error saving Map"
+               errorMessage = "Error saving Map for name " & partyName
+               If data.ContainsKey(errorMessageField) Then errorMessage = data.Item(errorMessageField) & " " & errorMessage
+               data.Item(errorMessageField) = errorMessage
             End Try
          Else
             errorMessage = "Different Party Type: (" & partyType & ") for name " & partyName
-            ' A non-"D" row adds to the entry that a "D" row already made for the same link. If no
-            ' such row came earlier, Item throws KeyNotFoundException outside any Try and the
-            ' whole load stops.
-            data = returnData.Item(docImageLink)
-            ' A second non-"D" row for the same link also throws here, because the "Error" key
-            ' already exists. So each link can carry at most one such row.
-            data.Add(errorMessageField, errorMessage)
+            ' Each further non-"D" row of a link adds its text to the entry's error text.
+            If data.ContainsKey(errorMessageField) Then errorMessage = data.Item(errorMessageField) & " " & errorMessage
+            data.Item(errorMessageField) = errorMessage
             Try
                returnData.Remove(docImageLink)
                returnData.Add(docImageLink, data)
@@ -542,6 +550,8 @@ Partial Module modMain
          myStatus.UpdateStatus("Loading " & dataType, False)
       End While
 
+      rows.Close()
+      cmd.Dispose()
       Return returnData
    End Function
 
@@ -609,6 +619,8 @@ Partial Module modMain
          myStatus.UpdateStatus("Loading " & dataType, False)
       End While
 
+      rows.Close()
+      cmd.Dispose()
       Return returnData
    End Function
 

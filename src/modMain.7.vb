@@ -306,8 +306,7 @@ Partial Module modMain
             ' neither is not stored.
             If Not String.IsNullOrEmpty(volumeField) Or Not String.IsNullOrEmpty(pageNumberField) Then
                 dvValidator.setBook(bookNumberField, logs, clsLog)
-                dvValidator.setVolume(GetDataField(odbcDataReader, _
-                                                   docVolField), logs, clsLog)
+                dvValidator.setVolume(volumeField, logs, clsLog)
 
                 pageLetterField = GetDataField(odbcDataReader, _
                                                docPageLetterField)

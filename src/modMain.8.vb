@@ -20,11 +20,12 @@ Module modMain
 
     ''' <summary>
     ''' Loads the bride rows, then the groom rows, for the license on the current source row. Each
-    ''' party is followed by its parents.
+    ''' party that was stored is followed by its parents.
     ''' </summary>
-    Public Sub ProcessMarriagePartiesFromDBTable(ByVal dr As OdbcDataReader, ByVal conDest As SqlConnection, ByVal iDocID As Integer, ByVal docNumToLog As String, ByVal logs As List(Of ConversionLog), ByVal licenseId As Integer?)
+    Public Sub ProcessMarriagePartiesFromDBTable(ByVal dr As OdbcDataReader, ByVal conSrc As OdbcConnection, ByVal conDest As SqlConnection, ByVal iDocID As Integer, ByVal docNumToLog As String, ByVal logs As List(Of ConversionLog), ByVal licenseId As Integer?)
         Try
             Dim cmd As OdbcCommand = New OdbcCommand()
+            cmd.Connection = conSrc
             Dim dt As DataTable = New DataTable()
             Dim da As OdbcDataAdapter = New OdbcDataAdapter()
             Dim log = New ConversionLog() With { _
@@ -53,14 +54,16 @@ Module modMain
                 ' Each party is stored before its parents, because the parents need the ID
                 ' returned here.
                 brideId = ProcessMarriageParties(dr, conDest, i, rowCount, logs, licenseId, MarriagePartiesValidator.Type.Bride)
-                ProcessMarriagePartiesParents(dr, conDest, i, rowCount, logs, brideId)
+                If brideId > 0 Then ProcessMarriagePartiesParents(dr, conDest, i, rowCount, logs, brideId)
             End While
+            dr.Close()
 
             SQL = "SELECT * FROM  WHERE LicenseNumber = ?"
             cmd.CommandText = SQL
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@LicenseNumber", LicenseNumber)
             da.SelectCommand = cmd
+            dt.Clear()
             da.Fill(dt)
             rowCount = dt.Rows.Count
             i = 0
@@ -68,7 +71,7 @@ Module modMain
             While dr.Read()
                 i = i + 1
                 groomId = ProcessMarriageParties(dr, conDest, i, rowCount, logs, licenseId, MarriagePartiesValidator.Type.Groom)
-                ProcessMarriagePartiesParents(dr, conDest, i, rowCount, logs, groomId)
+                If groomId > 0 Then ProcessMarriagePartiesParents(dr, conDest, i, rowCount, logs, groomId)
             End While
 
             dr.Close()
@@ -202,7 +205,7 @@ Module modMain
 
             ' The new ID is fetched after the store call, so this must stay directly after
             ' StoreMarriageParties.
-            Dim partyID As Integer = GetNewRecordID(conDest, "MarrageParties")
+            Dim partyID As Integer = GetNewRecordID(conDest, "MarriageParties")
             Return partyID
 
         Catch ex As Exception
@@ -223,8 +226,8 @@ Module modMain
             ConversionLogProvider.StoreConversionLogs(logs)
             logs.Clear()
         End If
-        ' This is reached only when an exception was caught. The caller then passes 0 to the
-        ' parents as the party ID.
+        ' This is reached only when an exception was caught. The caller then stores no parents
+        ' for the party.
         Return 0
     End Function
     ''' <summary>
@@ -362,6 +365,7 @@ Module modMain
             End If
         End While
 
+        drPipeline.Close()
         cmdPipeline.Dispose()
         cmdDest.Dispose()
     End Sub
@@ -396,12 +400,15 @@ Module modMain
             ConvDocNum = GetDocNumber(conDest, docID, departmentID)
 
             ' The log fields and the document ID are set only when a converted document number was
-            ' found.
+            ' found. Without one the pages would have no name of their own, and the document's
+            ' images are not converted: the exception is logged below.
             If Not String.IsNullOrEmpty(ConvDocNum) Then
                 log.DocID = docID
                 log.DocNumber = ConvDocNum
                 log.ConversionSection = ConversionSections.Images.ToString
                 validator.setDocID(docID)
+            Else
+                Throw New Exception("No converted document for image link " & DocImageFilename)
             End If
 
             ' The first four characters of the image link name the source subfolder. A link
@@ -525,11 +532,10 @@ Module modMain
             If imageCopyMoveType = CopyOrMoveImage.Move Then
                 ' Moving files
                 Try
-                    ' A failed move leaves the source in place. Every exception here is reported
-                    ' with the same already-exists text.
+                    ' A failed move leaves the source in place and is reported with its reason.
                     File.Move(sourceFile, dest & "\" & FileName)
                 Catch ex As Exception
-                    frmMain.WriteLogEntry(FileName & " image file already exists")
+                    frmMain.WriteLogEntry(FileName & " image file not moved: " & ex.Message)
                 End Try
             ElseIf imageCopyMoveType = CopyOrMoveImage.CopySkip Then
                 Try
@@ -545,16 +551,16 @@ Module modMain
                     Try
                         File.Copy(sourceFile, dest & "\" & FileName, True)
                     Catch ex As Exception
-                        frmMain.WriteLogEntry("Overwriting file " & FileName)
+                        frmMain.WriteLogEntry("Overwriting file " & FileName & " failed: " & ex.Message)
                     End Try
                 Else
                     File.Copy(sourceFile, dest & "\" & FileName, True)
                 End If
             End If
-            ' Registration runs even when the move or copy above failed, because those failures
-            ' are only logged. An image row is added once per document and page, so rerunning does
-            ' not duplicate it, and the page count is refreshed after each new row.
-            If Not ImageExists(con, DocumentID, PageNumber) Then
+            ' Registration runs only when the target file is there, so a failed move or copy
+            ' registers nothing. An image row is added once per document and page, so rerunning
+            ' does not duplicate it, and the page count is refreshed after each new row.
+            If File.Exists(dest & "\" & FileName) AndAlso Not ImageExists(con, DocumentID, PageNumber) Then
                 Images.StoreImage(img)
                 UpdateDocPages(con, DocumentID, GetDocPages(con, DocumentID))
             End If
