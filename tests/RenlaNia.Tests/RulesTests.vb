@@ -13,6 +13,8 @@ Public Class RulesTests
         Assert.Equal("ABCDEFG", logs(0).OriginalValue)
         Assert.Throws(Of ArgumentOutOfRangeException)(Function() ValidatorUtilities.checkStringForLengthError("ABCDEFG", "Book", 5, True))
         Assert.Equal("ABC", ValidatorUtilities.checkStringForLengthError("ABC", "Book", 5, False))
+        ' What is stored is the cleaned text.
+        Assert.Equal("AB C", ValidatorUtilities.checkStringForLengthError("AB" & vbTab & "C", "Book", 5, False))
     End Sub
 
     <Fact>

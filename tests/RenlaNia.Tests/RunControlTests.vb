@@ -9,15 +9,20 @@ Public Class RunControlTests
         File.WriteAllText(csv, "ImagePath,ImageFileName,PageNumber" & vbCrLf &
                           """Index Books\Grantor 1890-1900"",p1.tif,1" & vbCrLf &
                           """Index Books\Grantor 1890-1900"",p2.tif,2" & vbCrLf &
-                          """Index Books\Grantee 1890-1900"",missing.tif,1" & vbCrLf)
+                          """Index Books\Grantee 1890-1900"",missing.tif,1" & vbCrLf &
+                          """Index Books\\Grantor 1890-1900"",p3.tif,3" & vbCrLf &
+                          ",root.tif,1" & vbCrLf)
         TestDb.Run("load-export.sh", csv, TestDb.Work & "/historical.db")
         TestDb.AddImage("Index Books/Grantor 1890-1900/p1.tif")
         TestDb.AddImage("Index Books/Grantor 1890-1900/p2.tif")
+        TestDb.AddImage("Index Books/Grantor 1890-1900/p3.tif")
+        TestDb.AddImage("root.tif")
         Assert.Contains("ConvertHistoricalIndex finished", TestDb.RunJob("ConvertHistoricalIndex"))
 
         Assert.Equal({"1|Index Books|0", "2|Grantor 1890-1900|1", "3|Grantee 1890-1900|1"},
                      TestDb.Rows("SELECT ID, Name, IFNULL(ParentID, 0) FROM HistoricalIndexListings ORDER BY ID").ToArray())
-        Assert.Equal({"2|0001.tif|1", "2|0002.tif|2"}, TestDb.Rows("SELECT IndexListingID, FileName, PageNumber FROM HistoricalIndexImages ORDER BY ID").ToArray())
+        ' An empty path segment adds no folder; an image whose path names none is not listed.
+        Assert.Equal({"2|0001.tif|1", "2|0002.tif|2", "2|0004.tif|3"}, TestDb.Rows("SELECT IndexListingID, FileName, PageNumber FROM HistoricalIndexImages ORDER BY ID").ToArray())
         Dim target As String = TestDb.Work & "/resources/Images/Historical Index/Index Books/Grantor 1890-1900/"
         Assert.True(File.Exists(target & "0001.tif") AndAlso File.Exists(target & "0002.tif"))
         Assert.False(File.Exists(TestDb.Work & "/resources/Images/Historical Index/Index Books/Grantee 1890-1900/0003.tif"))

@@ -5,9 +5,9 @@ Public Class VitalRecordsTests
 
     <Fact>
     Public Sub BirthBecomesDocumentRecordAndParties()
-        TestDb.Reset("Births Index_DOCS.TXT", Docs & "1998-B0001,BIRTH,19980302,19980310,1000,1,,,00003,00012,,1998B00001,Y|1998-B0002,BIRTH,19980305,19980312,1115,1,,,00003,00013,,1998B00002,N",
+        TestDb.Reset("Births Index_DOCS.TXT", Docs & "1998-B0001,BIRTH,19980302,19980310,1000,1,,,00003,00012,,1998B00001,Y|1998-B0002,BIRTH,19980305,19980312,1115,1,,,00000,00013,,1998B00002,N",
                      "Births Index_MBKS.TXT", Mailback & "1998-B0001,1998B00001,JANE DOE,12 ELM ST,,SPRINGFIELD,TX,79001",
-                     "Births Index_NAMS.TXT", "DocImageLink,PartyType,PartyName|1998B00001,D,SMITH JOHN PAUL|1998B00001,I,SMITH MARY|1998B00001,F,SMITH PAUL|1998B00002,D,GARCIA LUIS ALBERTO DE LA|1998B00002,I,GARCIA ROSA|1998B00002,F,GARCIA JOSE",
+                     "Births Index_NAMS.TXT", "DocImageLink,PartyType,PartyName|1998B00001,D,SMITH JOHN PAUL|1998B00001,I,SMITH MARY|1998B00001,F,SMITH PAUL|1998B00002,D,GARCIA LUIS ALBERTO DE LA|1998B00002,F,GARCIA JOSE|1998B00002,F,GARCIA ROSA",
                      "Births Index_PRPG.TXT", "DocImageLink,BirthId,BirthCounty,BirthState,BirthCity,BirthNewName|1998B00001,142-98-000101,RANDALL,TX,SPRINGFIELD,SMITH JOHN P|1998B00002,142-98-000102,RANDALL,TX,CANYON,")
         TestDb.AddImage("Births Index/1998/1998B00001_0001.TIF")
         TestDb.Rows("INSERT INTO Instruments (InstrumentName, Code) VALUES ('BIRTH', 'BIRTH')")
@@ -27,16 +27,19 @@ Public Class VitalRecordsTests
         Assert.Equal({"SMITH JOHN PAUL|1|1", "SMITH MARY|2|1", "SMITH PAUL|2|2"}, TestDb.Rows("SELECT PartyName, PartyType, SortOrder FROM Parties WHERE DocumentID = 1 ORDER BY PartyType, SortOrder").ToArray())
         ' A child's name of more than four parts is logged, and the birth is still converted.
         Assert.Equal("2|GARCIA LUIS ALBERTO DE LA", TestDb.Scalar("SELECT DocID, NewValue FROM ConversionLogs WHERE Type = 'Too_Many_Names'"))
-        Assert.Equal("2|LUIS|ALBERTO DE LA|GARCIA", TestDb.Scalar("SELECT DocID, FirstName, MiddleName, LastName FROM BirthAndDeath WHERE DocID = 2"))
+        ' A second father's name goes to the empty mother slot.
+        Assert.Equal("2|LUIS|ALBERTO DE LA|GARCIA|GARCIA ROSA|GARCIA JOSE", TestDb.Scalar("SELECT DocID, FirstName, MiddleName, LastName, MotherName, FatherName FROM BirthAndDeath WHERE DocID = 2"))
+        ' The "00000" volume is no volume.
+        Assert.Equal({"1|00003", "2|"}, TestDb.Rows("SELECT DocumentId, IFNULL(VolCert, '') FROM DocumentInstruments ORDER BY ID").ToArray())
         ' Vital images are converted only when asked.
         Assert.Equal("0", TestDb.Scalar("SELECT COUNT(*) FROM Images"))
     End Sub
 
     <Fact>
     Public Sub DeathBecomesDocumentRecordAndParty()
-        TestDb.Reset("Deaths Index_DOCS.TXT", Docs & "2001-D0001,DEATH,20010220,20010301,0930,1,,,00007,00101,,2001D00001,Y|2001-D0002,DEATH,20010401,20010405,1400,1,,,00007,00102,,2001D00002,Y",
+        TestDb.Reset("Deaths Index_DOCS.TXT", Docs & "2001-D0001,DEATH,20010220,20010301,0930,1,,,00007,00101,,2001D00001,Y|2001-D0002,DEATH,20010401,20010405,1400,1,,,00000,00102,,2001D00002,Y",
                      "Deaths Index_MBKS.TXT", Mailback & "2001-D0001,2001D00001,SPRINGFIELD FUNERAL HOME,400 OAK AVE,,SPRINGFIELD,TX,79001",
-                     "Deaths Index_NAMS.TXT", "DocImageLink,PartyType,PartyName|2001D00001,D,SMITH ROBERT LEE|2001D00002,D,JONES MARTHA",
+                     "Deaths Index_NAMS.TXT", "DocImageLink,PartyType,PartyName|2001D00001,D,SMITH ROBERT LEE|2001D00002,X,JONES ANN|2001D00002,D,JONES MARTHA|2001D00002,X,JONES BOB",
                      "Deaths Index_PRPG.TXT", "DocImageLink,DeathId,DeathCounty,DeathBirthDate,DeathState,DeathCity,DeathAmendFiled,DeathAmendVol,DeathAmendPage|2001D00001,142-01-000050,RANDALL,1/5/1920,TX,SPRINGFIELD,Y,00008,00020|2001D00002,142-01-000051,RANDALL,19350730,TX,CANYON,,,")
         TestDb.AddImage("Deaths Index/2001/2001D00001_0001.TIF")
         TestDb.Form.chkConvVitalImages.Checked = True
@@ -52,6 +55,10 @@ Public Class VitalRecordsTests
         Assert.Equal("1|Death|ROBERT|LEE|SMITH|2001-02-20 00:00:00|1920-01-05 00:00:00",
                      TestDb.Scalar("SELECT DocID, RecordType, FirstName, MiddleName, LastName, DeathDate, BirthDate FROM BirthAndDeath WHERE DocID = 1"))
         Assert.Equal("SMITH ROBERT LEE|1|1", TestDb.Scalar("SELECT PartyName, PartyType, SortOrder FROM Parties WHERE DocumentID = 1"))
+        ' Other party rows, before or after the deceased's, are logged with the deceased's name.
+        Assert.Equal("2|MARTHA|JONES", TestDb.Scalar("SELECT DocID, FirstName, LastName FROM BirthAndDeath WHERE DocID = 2"))
+        Assert.Contains(TestDb.Rows("SELECT DocID, Exception FROM ConversionLogs"), Function(l) l.StartsWith("2|") AndAlso l.Contains("JONES ANN") AndAlso l.Contains("JONES BOB"))
+        Assert.Equal({"1|00007", "2|"}, TestDb.Rows("SELECT DocumentId, IFNULL(VolCert, '') FROM DocumentInstruments ORDER BY ID").ToArray())
         ' An unreadable birth date is logged; the death is still converted.
         Assert.Contains(TestDb.Rows("SELECT DocID, Comment FROM ConversionLogs"), Function(l) l.StartsWith("2|") AndAlso l.Contains("Invalid Birth Date"))
         ' With vital images asked for, the page found is copied and registered; the missing one is logged.
@@ -61,7 +68,7 @@ Public Class VitalRecordsTests
 
     <Fact>
     Public Sub MarriageLicenseBecomesDocumentLicenseAndParties()
-        TestDb.Reset("Marriages_DOCS.TXT", "DocNumber,LicenseNumber,DocType,RecordDate,RecordTime,MarriageDate,NumPages,Remark,Fee1,Fee2,Fee3,Fee4,Fee5,Book,Volume,Page,PageLetter,DocImageLink,ImageExists|1999-M0001,ML-1999-0001,MARRIAGE LICENSE,19990601,1030,19990612,1,,60.00,,,,,,00021,00200,,1999M00001,Y",
+        TestDb.Reset("Marriages_DOCS.TXT", "DocNumber,LicenseNumber,DocType,RecordDate,RecordTime,MarriageDate,NumPages,Remark,Fee1,Fee2,Fee3,Fee4,Fee5,Book,Volume,Page,PageLetter,DocImageLink,ImageExists|1999-M0001,ML-1999-0001,MARRIAGE LICENSE,19990601,1030,19990612,1,,60.00,,,,,,00000,00200,,1999M00001,Y",
                      "Marriages_MBKS.TXT", Mailback & "1999-M0001,1999M00001,MR AND MRS DAVID BROWN,22 PINE ST,,SPRINGFIELD,TX,79001",
                      "Marriages_NAMS.TXT", "DocImageLink,PartyType,PartyName|1999M00001,D,BROWN DAVID MICHAEL JR|1999M00001,I,WHITE SUSAN KAY|1999M00001,I,GREEN ANN",
                      "Marriages_PRPG.TXT", "DocImageLink,PropertyDescription|1999M00001,FIRST METHODIST CHURCH")
@@ -69,6 +76,7 @@ Public Class VitalRecordsTests
 
         Assert.Equal("1|ML-1999-0001|Marriage", TestDb.Scalar("SELECT d.ID, d.DocNumber, p.Name FROM Documents d JOIN Departments p ON p.ID = d.DepartmentID"))
         Assert.Equal("1|1999M00001|Marriage", TestDb.Scalar("SELECT DocID, DocumentID, Department FROM ConversionKeys"))
+        Assert.Equal("00200|", TestDb.Scalar("SELECT Page, IFNULL(VolCert, '') FROM DocumentInstruments"))
         Assert.Equal("1", TestDb.Scalar("SELECT COUNT(*) FROM EventLogs"))
         Dim state As String = TestDb.Scalar("SELECT ID FROM States WHERE Code = 'TX'")
         Assert.Equal("ML-1999-0001|1|1999-06-12 00:00:00|22 PINE ST|SPRINGFIELD|" & state & "|79001",
