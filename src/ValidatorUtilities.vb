@@ -1,10 +1,10 @@
 Imports ConversionStorage.Domain
 Public Class ValidatorUtilities
     ''' <summary>
-    ''' Returns the text to store. If the value fits, that is the text itself. If it is too long and
-    ''' logging is possible, it is the first fieldLimit characters plus a Truncation log entry;
-    ''' otherwise an ArgumentOutOfRangeException is thrown. For example, a limit of 50 and a
-    ''' 62-character value give the first 50 characters.
+    ''' Returns the text to store: the value as Cleaner.cleanText leaves it. If that fits, it is the
+    ''' cleaned text itself. If it is too long and logging is possible, it is its first fieldLimit
+    ''' characters plus a Truncation log entry; otherwise an ArgumentOutOfRangeException is thrown.
+    ''' For example, a limit of 50 and a 62-character value give the first 50 characters.
     ''' </summary>
     Public Shared Function checkStringForLengthError(ByVal value As String, ByVal fieldName As String, ByVal fieldLimit As Integer, ByVal logMessage As Boolean, Optional ByRef logs As List(Of ConversionLog) = Nothing, Optional ByVal logTemplate As ConversionLog = Nothing) As String
         'default case: we're not even allowed to log messages any potential errors

@@ -484,8 +484,8 @@ Partial Module modMain
    End Function
 
    ''' <summary>
-   ''' Builds a Deceased name for each DocImageLink, plus an Error entry when another party type
-   ''' follows.
+   ''' Builds a Deceased name for each DocImageLink, plus an Error entry when another party type or
+   ''' a second deceased comes with it, before or after.
    ''' </summary>
    Public Function loadDeathNamesData(ByVal conSrc As OdbcConnection, logs As List(Of ConversionStorage.Domain.ConversionLog), ByVal nameTable As String, ByVal dataType As String) As Dictionary(Of String, Dictionary(Of String, String))
       Dim returnData As New Dictionary(Of String, Dictionary(Of String, String))
