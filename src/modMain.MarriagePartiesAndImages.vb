@@ -6,7 +6,7 @@ Imports Microsoft.VisualBasic.ControlChars
 Imports RenlaNia.ConversionStorage.Domain
 Imports RenlaNia.ConversionStorage.DataController
 
-Module modMain
+Partial Module modMain
     Private Const docImageLinkField As String = "DocImageLink"
     Private Const imageExistsField As String = "ImageExists"
     Private Const realPropertySourceImageFolder As String = "Real Property"
