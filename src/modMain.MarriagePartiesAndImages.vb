@@ -3,8 +3,8 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports System.IO.Path
 Imports Microsoft.VisualBasic.ControlChars
-Imports RenlaNia.ConversionStorage.Domain
-Imports RenlaNia.ConversionStorage.DataController
+Imports ConversionStorage.Domain
+Imports ConversionStorage.DataController
 
 Partial Module modMain
     Private Const docImageLinkField As String = "DocImageLink"
