@@ -18,7 +18,7 @@ Partial Module modMain
     Public Sub ProcessCustomers(ByVal dr As OdbcDataReader, ByVal con As SqlConnection, _
                                 ByVal status As Status, ByVal logs As List(Of ConversionStorage.Domain.ConversionLog))
         Dim validator As CustomersValidator = New CustomersValidator
-        Dim fullName, success, returnAddress1, returnAddress2, returnCity, returnState, returnZip, returnPhone, _
+        Dim fullName, statusText, returnAddress1, returnAddress2, returnCity, returnState, returnZip, returnPhone, _
         returnFax, returnEmail, returnContact, creditCustomer, debitCustomer, externalID As String
 
         Dim customer As Customer
@@ -86,9 +86,9 @@ Partial Module modMain
 
             customer = validator.Validate
 
-            success = "Converting customer " & customer.CustName
+            statusText = "Converting customer " & customer.CustName
             ' Padded to 75 characters so each status line has the same width.
-            status.UpdateStatus(success.PadRight(75, " "c), False)
+            status.UpdateStatus(statusText.PadRight(75, " "c), False)
 
             InsertCustomer(con, customer)
 
@@ -144,35 +144,31 @@ Partial Module modMain
 
         Dim logs As New List(Of ConversionStorage.Domain.ConversionLog)
 
-        Dim counter, fileCount As Integer
-        Dim fromFile As String
+        Dim counter As Integer
 
-        fileCount = 0
         counter = 0
 
 
         cmdSelect.Connection = conSrc
         cmdDest.Connection = conDest
-        fromFile = "SELECT * FROM []"
-        cmdSelect.CommandText = fromFile
+        cmdSelect.CommandText = "SELECT * FROM []"
 
         da.SelectCommand = cmdSelect
         ' The table is filled only to count rows for the status total. A second query through the
         ' reader does the conversion.
         da.Fill(dt)
-        Dim recCount As Integer = dt.Rows.Count
-        Dim status As New Status(recCount)
+        Dim status As New Status(dt.Rows.Count)
 
-        Dim fileNumber As Integer = 0
+        Dim rowNumber As Integer = 0
 
         dr = cmdSelect.ExecuteReader()
         While dr.Read()
-            fileNumber += 1
+            rowNumber += 1
 
             ' counter restarts whenever the row count reaches a multiple of 1000. It runs 1..999
             ' for the first 999 rows, then 1..1000 for each later block: row 1000 gets 1 and row
             ' 1999 gets 1000.
-            If (fileNumber Mod 1000) = 0 Then
+            If (rowNumber Mod 1000) = 0 Then
                 counter = 0
             End If
 
@@ -201,24 +197,22 @@ Partial Module modMain
     ''' Converts one vault row: ensures the folder chain exists, then copies or moves the image and
     ''' records it. There is no Try block, so an exception here stops the loop in ConvertBookVault.
     ''' </summary>
-    Public Sub ProcessBookVault(ByVal dr As OdbcDataReader, ByVal conDest As SqlConnection, ByVal cmdDest As SqlCommand, ByVal status As Status, ByVal file As Integer, ByVal logs As List(Of ConversionStorage.Domain.ConversionLog))
+    Public Sub ProcessBookVault(ByVal dr As OdbcDataReader, ByVal conDest As SqlConnection, ByVal cmdDest As SqlCommand, ByVal status As Status, ByVal fileCounter As Integer, ByVal logs As List(Of ConversionStorage.Domain.ConversionLog))
         Dim validator As New BookVaultValidator
-        Dim sourcePath, listingName, vaultText, fullText, relativePath, imageName, sourceFullName, destinationPath As String
-        Dim imagePageNumber, lastIndex As Integer
+        Dim sourcePath, listingName, vaultText, relativePath, imageName, sourceFullName, destinationPath As String
+        Dim imagePageNumber As Integer
 
-        Dim fileNum As String
+        Dim destinationFileName As String
 
         Dim bvListing As BookVaultListing
         Dim bvImage As BookVaultImage
         Dim imageValidator As BookVaultImageValidator
-        Dim existingFolderID, parentFolderID, pageNumber As Integer
-        Dim sSQL As String
+        Dim existingFolderID, parentFolderID, segmentNumber As Integer
 
         vaultText = String.Empty
         ' The image is renamed from the running counter, not from its source name. Counter 7 gives
         ' "0007.tif" and counter 1000 gives "1000.tif".
-        fileNum = file.ToString.PadLeft(4, "0"c) + ".tif"
-        fullText = String.Empty
+        destinationFileName = fileCounter.ToString.PadLeft(4, "0"c) + ".tif"
 
         listingName = String.Empty
         If Not String.IsNullOrEmpty(bookVaultListingNameFromField) Then
@@ -243,35 +237,33 @@ Partial Module modMain
         ' sourceFullName & sourcePath & imageName form a file path.
         If Not sourcePath.EndsWith("\") Then sourcePath &= "\"
 
-        Dim tfn As List(Of String) = New List(Of String)
+        Dim folderNames As List(Of String) = New List(Of String)
         If (Not String.IsNullOrEmpty(sourcePath)) Then
-            Dim t, goat As String
-            t = sourcePath
+            Dim remainingPath, segment As String
+            remainingPath = sourcePath
             ' Splits the path on backslashes into folder names. With sourcePath "Deeds\Vol1\" and
             ' vaultText "0012" the list becomes Deeds, Vol1, 0012.
-            While (t.Contains("\"))
-                goat = t.Substring(0, t.IndexOf("\") + 1)
-                t = t.Substring(goat.Length, t.Length - goat.Length)
-                If (goat.EndsWith("\")) Then goat = goat.Substring(0, goat.Length - 1)
-                tfn.Add(goat)
+            While (remainingPath.Contains("\"))
+                segment = remainingPath.Substring(0, remainingPath.IndexOf("\") + 1)
+                remainingPath = remainingPath.Substring(segment.Length, remainingPath.Length - segment.Length)
+                If (segment.EndsWith("\")) Then segment = segment.Substring(0, segment.Length - 1)
+                folderNames.Add(segment)
             End While
-            If (Not String.IsNullOrEmpty(t)) Then tfn.Add(t)
-            tfn.Add(vaultText)
+            If (Not String.IsNullOrEmpty(remainingPath)) Then folderNames.Add(remainingPath)
+            folderNames.Add(vaultText)
         End If
 
         existingFolderID = 0
         parentFolderID = 0
-        lastIndex = 0
-        pageNumber = 0
+        segmentNumber = 0
         status.UpdateStatus("Converting Book Vault records from " & sourcePath, False)
 
         ' Walks the path segments from the top. The first segment is looked up as a root folder,
         ' and each later one under the ID found or created for the segment before it. After the
         ' loop existingFolderID is the deepest folder, which the image record is attached to.
-        ' pageNumber here only counts segments.
-        For Each s As String In tfn
-            pageNumber += 1
-            If pageNumber = 1 Then
+        For Each s As String In folderNames
+            segmentNumber += 1
+            If segmentNumber = 1 Then
                 'Look for the first element on the 
                 existingFolderID = GlobalMethods.GetBookVaultFolderID(conDest, s)
                 If existingFolderID = 0 Then
@@ -319,8 +311,7 @@ Partial Module modMain
             thisBatchCopyType = GlobalMethods.CopyOrMoveImage.Move
         End If
 
-        sSQL = "SELECT OptionValue FROM Options WHERE OptionKey = 'resource_path'"
-        cmdDest.CommandText = sSQL
+        cmdDest.CommandText = "SELECT OptionValue FROM Options WHERE OptionKey = 'resource_path'"
 
         ' The destination root is the resource_path option plus "\Images\", queried again for
         ' every row. The final folder is that root plus relativePath.
@@ -331,9 +322,9 @@ Partial Module modMain
         End If
 
         imagePageNumber = 1
-        If Not String.IsNullOrEmpty("") Then
-            If Not IsDBNull(dr.Item("")) Then
-                imagePageNumber = CInt(Val(dr.Item("") & ""))
+        If Not String.IsNullOrEmpty(bookVaultPageNumberField) Then
+            If Not IsDBNull(dr.Item(bookVaultPageNumberField)) Then
+                imagePageNumber = CInt(Val(dr.Item(bookVaultPageNumberField) & ""))
             End If
         End If
 
@@ -344,13 +335,12 @@ Partial Module modMain
 
         ' Rows whose image file does not exist are skipped without a log entry.
         If System.IO.File.Exists(sourceFullName & sourcePath & imageName) Then
-            GlobalMethods.StoreBookVaultImage(sourceFullName & sourcePath & imageName, destinationPath & "\" & fileNum, thisBatchCopyType)
+            GlobalMethods.StoreBookVaultImage(sourceFullName & sourcePath & imageName, destinationPath & "\" & destinationFileName, thisBatchCopyType)
             imageValidator.setBookVaultListingID(existingFolderID)
-            imageValidator.setFileName(fileNum)
+            imageValidator.setFileName(destinationFileName)
             imageValidator.setRelativePath(relativePath)
             imageValidator.setPageNumber(imagePageNumber)
 
-            bvImage = New Domain.BookVaultImage
             bvImage = imageValidator.Validate
             DataController.BookVaultImages.StoreBookVaultImage(bvImage)
 
@@ -374,33 +364,29 @@ Partial Module modMain
 
         Dim logs As New List(Of ConversionStorage.Domain.ConversionLog)
 
-        Dim counter, fileCount As Integer
-        Dim fromFile As String
+        Dim counter As Integer
 
-        fileCount = 0
         counter = 0
 
 
         cmdSelect.Connection = conSrc
         cmdDest.Connection = conDest
-        fromFile = "SELECT * FROM tblNewIndex"
-        cmdSelect.CommandText = fromFile
+        cmdSelect.CommandText = "SELECT * FROM tblNewIndex"
 
 
         da.SelectCommand = cmdSelect
         da.Fill(dt)
 
 
-        Dim recCount As Integer = dt.Rows.Count
-        Dim status As New Status(recCount)
+        Dim status As New Status(dt.Rows.Count)
 
         dr = cmdSelect.ExecuteReader
 
-        Dim fileNumber As Integer = 0
+        Dim rowNumber As Integer = 0
         While dr.Read()
-            fileNumber += 1
+            rowNumber += 1
 
-            If (fileNumber Mod 1000) = 0 Then
+            If (rowNumber Mod 1000) = 0 Then
                 counter = 0
             End If
 
@@ -422,33 +408,32 @@ Partial Module modMain
         cmdSelect.Dispose()
         cmdDest.Dispose()
     End Sub
-    Public Sub ProcessHistoricalIndex(ByVal dr As OleDbDataReader, ByVal conDest As SqlConnection, ByVal cmdDest As SqlCommand, ByVal status As Status, ByVal file As Integer, ByVal logs As List(Of ConversionStorage.Domain.ConversionLog))
+    Public Sub ProcessHistoricalIndex(ByVal dr As OleDbDataReader, ByVal conDest As SqlConnection, ByVal cmdDest As SqlCommand, ByVal status As Status, ByVal fileCounter As Integer, ByVal logs As List(Of ConversionStorage.Domain.ConversionLog))
         Dim validator As New HistoricalIndexListingValidator
         Dim sourcePath, vaultText, relativePath, imageName, sourceFullName, _
-            destinationPath, fileNum, fileNumberTo, fileNumberFrom As String
+            destinationPath, destinationFileName, fileNumberTo, fileNumberFrom As String
 
-        Dim imagePageNumber, lastIndex As Integer
+        Dim imagePageNumber As Integer
 
         Dim hiListing As HistoricalIndexListing
         Dim hiImage As HistoricalIndexImage
         Dim imageValidator As HistoricalIndexImageValidator
-        Dim existingFolderID, parentFolderID, pageNumber As Integer
-        Dim sSQL As String
+        Dim existingFolderID, parentFolderID, segmentNumber As Integer
 
         vaultText = String.Empty
-        fileNum = file.ToString.PadLeft(4, "0"c) + ".tif"
+        destinationFileName = fileCounter.ToString.PadLeft(4, "0"c) + ".tif"
         fileNumberFrom = String.Empty
 
-        If Not String.IsNullOrEmpty("") Then
-            If Not IsDBNull(dr.Item("")) Then
-                fileNumberFrom = Trim(dr.Item(""))
+        If Not String.IsNullOrEmpty(sHIListingNameFromField) Then
+            If Not IsDBNull(dr.Item(sHIListingNameFromField)) Then
+                fileNumberFrom = Trim(dr.Item(sHIListingNameFromField))
             End If
         End If
 
         fileNumberTo = String.Empty
-        If Not String.IsNullOrEmpty("") Then
-            If Not IsDBNull(dr.Item("")) Then
-                fileNumberTo = Trim(dr.Item(""))
+        If Not String.IsNullOrEmpty(sHIListingNameToField) Then
+            If Not IsDBNull(dr.Item(sHIListingNameToField)) Then
+                fileNumberTo = Trim(dr.Item(sHIListingNameToField))
             End If
         End If
 
@@ -476,28 +461,27 @@ Partial Module modMain
         ' relativePath keeps the path without the trailing backslash added here.
         If Not sourcePath.EndsWith("\") Then sourcePath &= "\"
 
-        Dim tfn As List(Of String) = New List(Of String)
+        Dim folderNames As List(Of String) = New List(Of String)
         If (Not String.IsNullOrEmpty(sourcePath)) Then
-            Dim t, goat As String
-            t = sourcePath
-            While (t.Contains("\"))
-                goat = t.Substring(0, t.IndexOf("\") + 1)
-                t = t.Substring(goat.Length, t.Length - goat.Length)
-                If (goat.EndsWith("\")) Then goat = goat.Substring(0, goat.Length - 1)
-                tfn.Add(goat)
+            Dim remainingPath, segment As String
+            remainingPath = sourcePath
+            While (remainingPath.Contains("\"))
+                segment = remainingPath.Substring(0, remainingPath.IndexOf("\") + 1)
+                remainingPath = remainingPath.Substring(segment.Length, remainingPath.Length - segment.Length)
+                If (segment.EndsWith("\")) Then segment = segment.Substring(0, segment.Length - 1)
+                folderNames.Add(segment)
             End While
-            If (Not String.IsNullOrEmpty(t)) Then tfn.Add(t)
+            If (Not String.IsNullOrEmpty(remainingPath)) Then folderNames.Add(remainingPath)
         End If
 
         existingFolderID = 0
         parentFolderID = 0
-        lastIndex = 0
-        pageNumber = 0
+        segmentNumber = 0
         status.UpdateStatus("Converting Historical Index records from " & sourcePath, False)
 
-        For Each s As String In tfn
-            pageNumber += 1
-            If pageNumber = 1 Then
+        For Each s As String In folderNames
+            segmentNumber += 1
+            If segmentNumber = 1 Then
                 'Look for the first element on the 
                 existingFolderID = GlobalMethods.GetHistoricalFolderID(conDest, s)
                 If existingFolderID = 0 Then
@@ -542,8 +526,7 @@ Partial Module modMain
             thisBatchCopyType = GlobalMethods.CopyOrMoveImage.Move
         End If
 
-        sSQL = "SELECT OptionValue FROM Options WHERE OptionKey = 'resource_path'"
-        cmdDest.CommandText = sSQL
+        cmdDest.CommandText = "SELECT OptionValue FROM Options WHERE OptionKey = 'resource_path'"
 
         destinationPath = cmdDest.ExecuteScalar & "\Images\"
 
@@ -562,13 +545,12 @@ Partial Module modMain
 
         ' An image whose path names no folder has no listing to be recorded under, and is skipped.
         If existingFolderID > 0 AndAlso System.IO.File.Exists(sourceFullName & sourcePath & imageName) Then
-            GlobalMethods.StoreHistoricalIndexImage(sourceFullName & sourcePath & imageName, destinationPath & "\" & fileNum, thisBatchCopyType)
+            GlobalMethods.StoreHistoricalIndexImage(sourceFullName & sourcePath & imageName, destinationPath & "\" & destinationFileName, thisBatchCopyType)
             imageValidator.setIndexListingID(existingFolderID)
-            imageValidator.setFileName(fileNum)
+            imageValidator.setFileName(destinationFileName)
             imageValidator.setRelativePath(relativePath)
             imageValidator.setPageNumber(imagePageNumber)
 
-            hiImage = New Domain.HistoricalIndexImage
             hiImage = imageValidator.Validate
             DataController.HistoricalIndexImages.StoreHistoricalIndexImage(hiImage)
         End If
@@ -631,16 +613,13 @@ Partial Module modMain
         namesInfo = loadBirthNamesData(conSrc, logs, birthPartiesTable, "Birth Party Names")
         legalInfo = loadBirthLegalData(conSrc, logs, birthLegalTable, "Birth Legal Data")
 
-        Dim recCount As Integer = 0
         sSQL = "SELECT * FROM [Births Index_DOCS.TXT]"
         cmdSelect.CommandText = sSQL
 
         da.SelectCommand = cmdSelect
         da.Fill(dt)
 
-        recCount = dt.Rows.Count
-
-        Dim status As New Status(recCount)
+        Dim status As New Status(dt.Rows.Count)
 
         dr = cmdSelect.ExecuteReader()
 
@@ -653,33 +632,30 @@ Partial Module modMain
             End If
 
             ' Shows the document number so a stalled run can be traced to its row.
-            status.UpdateStatus("Converting Birth Doc# " & GlobalMethods.FixDocumentNumbers(GlobalMethods.GetDataField(dr, "DocNumber")), False)
+            status.UpdateStatus("Converting Birth Doc# " & GlobalMethods.FixDocumentNumbers(GlobalMethods.GetDataField(dr, sDocNumberField)), False)
 
-            Dim causeKey As String = GlobalMethods.GetDataField(dr, docImageLinkField)
+            Dim imageLink As String = GlobalMethods.GetDataField(dr, docImageLinkField)
             Dim addrInfo As Dictionary(Of String, String)
             Dim parties As Dictionary(Of String, String)
             Dim legal As Dictionary(Of String, String)
 
-            addrInfo = New Dictionary(Of String, String)
             ' The Dictionary indexer throws when the key is absent. Catching it turns a missing
             ' entry into Nothing, which is what ProcessBirth receives for documents without
-            ' addresses, parties or legal data. The New dictionaries above are always replaced.
+            ' addresses, parties or legal data.
             Try
-                addrInfo = addressInfo(causeKey)
+                addrInfo = addressInfo(imageLink)
             Catch ex As Exception
                 addrInfo = Nothing
             End Try
 
-            parties = New Dictionary(Of String, String)
             Try
-                parties = namesInfo(causeKey)
+                parties = namesInfo(imageLink)
             Catch ex As Exception
                 parties = Nothing
             End Try
 
-            legal = New Dictionary(Of String, String)
             Try
-                legal = legalInfo(causeKey)
+                legal = legalInfo(imageLink)
             Catch ex As Exception
                 legal = Nothing
             End Try
