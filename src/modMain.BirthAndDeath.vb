@@ -41,14 +41,11 @@ Partial Module modMain
         Dim partyName As String
 
         Dim cmdDest As SqlCommand
-        Dim cmdSrc As OdbcCommand
         ' The doc number starts as "Unknown" so that logs written before it is read still have a
         ' label.
         Dim currentDoc As New ConversionLog With {.DocNumber = "Unknown", .ConversionSection = ConversionSections.Birth.ToString}
 
-        cmdSrc = New OdbcCommand
         cmdDest = New SqlCommand
-        cmdSrc.Connection = conSrc
         cmdDest.Connection = conDest
         Dim docId As New Integer
 
@@ -67,13 +64,11 @@ Partial Module modMain
             Dim imageLink As String
 
             'get the document number
-            documentNumber = GlobalMethods.GetDataField(odbcDataReader, "DocNumber")
+            documentNumber = GlobalMethods.GetDataField(odbcDataReader, sDocNumberField)
             ' The document number is cleaned before FixDocumentNumbers, and the result is used for
             ' every log label after this point.
             documentNumber = Cleaner.cleanText(documentNumber, logs, currentDoc)
             documentNumber = FixDocumentNumbers(documentNumber)
-            currentDoc.DocNumber = documentNumber
-            docValidator.setDocNumber(documentNumber)
             currentDoc.DocNumber = documentNumber
             docValidator.setDocNumber(documentNumber)
 
@@ -136,17 +131,17 @@ Partial Module modMain
             End If
 
             'insert num pages
-            docValidator.setPages(GlobalMethods.ParseInteger(GlobalMethods.GetDataField(odbcDataReader, "NumPages"), "NumPages", True, 0, logs, currentDoc), True, logs, currentDoc)
+            docValidator.setPages(GlobalMethods.ParseInteger(GlobalMethods.GetDataField(odbcDataReader, pagesField), "NumPages", True, 0, logs, currentDoc), True, logs, currentDoc)
 
             'set the legal description values
             If Not IsNothing(docLegals) Then
 
                 ' Dictionary.Item throws KeyNotFoundException when the key is absent. That ends
                 ' this record in the outer Catch before the document is inserted.
-                Dim bName As String = docLegals.Item(birthNewName)
+                Dim newName As String = docLegals.Item(birthNewName)
 
-                If Not bName.Equals("") Then
-                    docValidator.setNotes("BIRTH NEW NAME: " & bName, logs, currentDoc)
+                If Not newName.Equals("") Then
+                    docValidator.setNotes("BIRTH NEW NAME: " & newName, logs, currentDoc)
                 End If
 
                 'set the file number from the BirthId value
@@ -173,7 +168,7 @@ Partial Module modMain
                 End If
 
                 'set the birth state
-                Dim state As String = (docLegals.Item(birthState))
+                Dim state As String = docLegals.Item(birthState)
 
                 If Not state.Equals("") Then
                     docValidator.setNotes("BIRTH ST: " & state, logs, currentDoc)
@@ -182,7 +177,7 @@ Partial Module modMain
             End If
 
             'insert the document type
-            Dim docType As String = GlobalMethods.GetDataField(odbcDataReader, "DocType")
+            Dim docType As String = GlobalMethods.GetDataField(odbcDataReader, DocTypeCodeField)
             docValidator.setInstrumentName(conDest, docType, True, logs, currentDoc)
 
             'set the return-to values
@@ -211,7 +206,7 @@ Partial Module modMain
 
                 ' The conversion key links the new document id to the source image link under the
                 ' Birth department.
-                conversionKey = New ConversionKey With {.DocID = docId, .DocumentID = imageLink, .Department = "Birth", .AttachmentID = String.Empty}
+                conversionKey = New ConversionKey With {.DocID = docId, .DocumentID = imageLink, .Department = depName, .AttachmentID = String.Empty}
                 ConversionKeyProvider.StoreConversionKey(conversionKey)
 
                 'validate and write the document instrument
@@ -247,27 +242,27 @@ Partial Module modMain
 
                     'split child name into first, middle, last
                     incomingPartyName = child
-                    Dim fName2 As String = ""
-                    Dim mName2 As String = ""
+                    Dim firstName As String = ""
+                    Dim middleName As String = ""
 
                     ' The first word is taken as the last name and the rest is split into first
                     ' and middle. For example, "SMITH JOHN PAUL" gives last SMITH, first JOHN and
                     ' middle PAUL.
                     If incomingPartyName.Contains(" ") Then
-                        fName2 = incomingPartyName.Substring(incomingPartyName.IndexOf(" ") + 1)
+                        firstName = incomingPartyName.Substring(incomingPartyName.IndexOf(" ") + 1)
                         incomingPartyName = incomingPartyName.Substring(0, incomingPartyName.IndexOf(" "))
                     End If
 
 
-                    If fName2.Contains(" ") Then
-                        mName2 = fName2.Substring(fName2.IndexOf(" ") + 1)
-                        fName2 = fName2.Substring(0, fName2.IndexOf(" "))
+                    If firstName.Contains(" ") Then
+                        middleName = firstName.Substring(firstName.IndexOf(" ") + 1)
+                        firstName = firstName.Substring(0, firstName.IndexOf(" "))
                     End If
 
                     ' A space left in the middle name means four or more parts. For example,
                     ' "SMITH JOHN PAUL JR" keeps "PAUL JR" as the middle name and is logged as too
                     ' many names.
-                    If mName2.Contains(" ") Then
+                    If middleName.Contains(" ") Then
 
                         Dim tooManyNamesLog As ConversionLog = New ConversionLog With
                     {
@@ -287,8 +282,8 @@ Partial Module modMain
                     End If
 
                     'write the data to the database
-                    validator.setFirstName(fName2, True, logs, currentDoc)
-                    validator.setMiddleName(mName2, True, logs, currentDoc)
+                    validator.setFirstName(firstName, True, logs, currentDoc)
+                    validator.setMiddleName(middleName, True, logs, currentDoc)
                     validator.setLastName(incomingPartyName, True, logs, currentDoc)
 
                     Dim party As Party
@@ -307,8 +302,6 @@ Partial Module modMain
                     partiesValidator.setSortOrder(sort + 1)
                     partiesValidator.setPartyType(partyType)
                     partiesValidator.setDocID(docId)
-
-                    party = New Party
 
                     party = partiesValidator.Validate()
 
@@ -340,8 +333,6 @@ Partial Module modMain
                         partiesValidator.setPartyType(partyType)
                         partiesValidator.setDocID(docId)
 
-                        party = New Party
-
                         party = partiesValidator.Validate()
 
                         If Not party Is Nothing Then
@@ -369,8 +360,6 @@ Partial Module modMain
                         partiesValidator.setSortOrder(sort + 1)
                         partiesValidator.setPartyType(partyType)
                         partiesValidator.setDocID(docId)
-
-                        party = New Party
 
                         party = partiesValidator.Validate()
 
@@ -532,21 +521,18 @@ Partial Module modMain
         'Legal Data
         docLegals = loadDeathLegalData(conSrc, logs, deathLegalTable, "Death Legal Data")
 
-        Dim intCount As Integer = 0
-
         sql = "SELECT * FROM [Deaths Index_DOCS.TXT]"
         cmdSrc.CommandText = sql
         dadDocs.SelectCommand = cmdSrc
         ' The table is filled only to count rows for the status bar. The rows themselves are read
         ' again through the reader.
         dadDocs.Fill(tblDocs)
-        intCount = tblDocs.Rows.Count
-        Dim stsBar As New Status(intCount)
+        Dim stsBar As New Status(tblDocs.Rows.Count)
 
         ' This re-runs the same SELECT on cmdSrc, so the rows read here match the count above.
-        Dim odrBirths As OdbcDataReader = cmdSrc.ExecuteReader()
+        Dim odrDeaths As OdbcDataReader = cmdSrc.ExecuteReader()
 
-        Do While odrBirths.Read()
+        Do While odrDeaths.Read()
 
             ' Cancel is checked before each row, so the current document always finishes before
             ' the loop stops.
@@ -557,41 +543,41 @@ Partial Module modMain
 
             stsBar.incrementCount()
 
-            stsBar.UpdateStatus("Converting Death Doc# " & GlobalMethods.FixDocumentNumbers(GlobalMethods.GetDataField(odrBirths, "DocNumber")), False)
+            stsBar.UpdateStatus("Converting Death Doc# " & GlobalMethods.FixDocumentNumbers(GlobalMethods.GetDataField(odrDeaths, sDocNumberField)), False)
 
             ' The image link is the key shared by the address, name and legal lookups.
-            Dim currDoc As String = GetDataField(odrBirths, docImageLinkField)
+            Dim imageLink As String = GetDataField(odrDeaths, docImageLinkField)
 
-            Dim addressData As New Dictionary(Of String, String)
+            Dim addressData As Dictionary(Of String, String)
 
             ' A document with no matching entry gets Nothing instead of an empty dictionary.
             Try
-                addressData = docAddresses.Item(currDoc)
+                addressData = docAddresses.Item(imageLink)
             Catch Ex As Exception
                 addressData = Nothing
             End Try
 
-            Dim namesData As New Dictionary(Of String, String)
+            Dim namesData As Dictionary(Of String, String)
 
             Try
-                namesData = docNames.Item(currDoc)
+                namesData = docNames.Item(imageLink)
             Catch Ex As Exception
                 namesData = Nothing
             End Try
 
-            Dim legalData As New Dictionary(Of String, String)
+            Dim legalData As Dictionary(Of String, String)
 
             Try
-                legalData = docLegals.Item(currDoc)
+                legalData = docLegals.Item(imageLink)
             Catch Ex As Exception
                 legalData = Nothing
             End Try
 
-            ProcessDeath(odrBirths, conSrc, conDest, convertImages, logs, addressData, namesData, legalData)
+            ProcessDeath(odrDeaths, conSrc, conDest, convertImages, logs, addressData, namesData, legalData)
 
         Loop
 
-        odrBirths.Close()
+        odrDeaths.Close()
 
 
         cmdSrc.Dispose()
