@@ -27,11 +27,10 @@ Partial Module modMain
         Dim command As New SqlClient.SqlCommand
         command.Connection = conDest
 
-        Dim attrValue As String 'this is for general purposes to hold the attribute value before setting in the document
-        ' days holds the new Documents record ID and stays 0 until the insert succeeds.
-        Dim days As Integer = 0
+        ' docId holds the new Documents record ID and stays 0 until the insert succeeds.
+        Dim docId As Integer = 0
 
-        'Start designVal metadata records
+        'Start department metadata records
         Dim deptid As Integer = 0
 
         Try
@@ -40,7 +39,7 @@ Partial Module modMain
 
 
             Dim docNumber As String
-            docNumber = GetDataField(odbcDataReader, "DocNumber")
+            docNumber = GetDataField(odbcDataReader, sDocNumberField)
             docNumber = cleanText(docNumber, logs, conLog)
             docNumber = FixDocumentNumbers(docNumber)
             conLog.DocNumber = docNumber
@@ -69,7 +68,7 @@ Partial Module modMain
                 deathValidator.setDeathDate(dateDeath, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, conLog)
             End If
 
-            documentValidator.setInstrumentName(conDest, GetDataField(odbcDataReader, "DocType"), True, logs, conLog)
+            documentValidator.setInstrumentName(conDest, GetDataField(odbcDataReader, DocTypeCodeField), True, logs, conLog)
             documentValidator.setNotes(GetDataField(odbcDataReader, ""), logs, conLog)
 
             Dim docBook As String = GetDataField(odbcDataReader, docBookField)
@@ -97,7 +96,7 @@ Partial Module modMain
                 End If
             End If
 
-            documentValidator.setPages(ParseInteger(GetDataField(odbcDataReader, "NumPages"), "NumPages", True, 0, logs, conLog), True, logs, conLog)
+            documentValidator.setPages(ParseInteger(GetDataField(odbcDataReader, pagesField), "NumPages", True, 0, logs, conLog), True, logs, conLog)
 
             'legal parties
             If Not IsNothing(docLegals) Then
@@ -121,9 +120,9 @@ Partial Module modMain
                             deathValidator.setBirthDate(dateBirth, DATE_FORMAT, Nothing, True, logs, conLog)
                         Else
                             Dim l As New ConversionStorage.Domain.ConversionLog
-                            ' days is still 0 here because the document is inserted later. The
+                            ' docId is still 0 here because the document is inserted later. The
                             ' DocID is overwritten when the logs are flushed.
-                            l.DocID = days
+                            l.DocID = docId
                             l.DocNumber = docNumber
                             l.OriginalValue = String.Empty
                             l.NewValue = dateOfBirth
@@ -192,28 +191,28 @@ Partial Module modMain
             Dim document As ConversionStorage.Domain.Document
             document = documentValidator.Validate(logs, conLog)
 
-            ' If the insert reports no rows, days stays 0. The conversion key, instrument and
+            ' If the insert reports no rows, docId stays 0. The conversion key, instrument and
             ' event log are then skipped, but the logs and death record below are still stored
             ' with DocID 0.
             If InsertDocRecord(conDest, document) > 0 Then
-                ' days must be set here, before the conversion key, document instrument, event
+                ' docId must be set here, before the conversion key, document instrument, event
                 ' log, party and death record use it as the document ID.
-                days = GetNewRecordID(conDest, "Documents")
+                docId = GetNewRecordID(conDest, "Documents")
 
-                Dim documentID As String = GetDataField(odbcDataReader, docImageLinkField)
+                Dim imageLink As String = GetDataField(odbcDataReader, docImageLinkField)
                 Dim key As New ConversionStorage.Domain.ConversionKey
-                key.DocID = days
-                key.DocumentID = documentID
+                key.DocID = docId
+                key.DocumentID = imageLink
                 key.Department = "Death"
                 key.AttachmentID = String.Empty
                 ConversionStorage.DataController.ConversionKeyProvider.StoreConversionKey(key)
 
-                Dim documentInstruments As ConversionStorage.Domain.DocumentInstrument = documentValidator.ValidateDocInstrument(days)
+                Dim documentInstruments As ConversionStorage.Domain.DocumentInstrument = documentValidator.ValidateDocInstrument(docId)
                 ConversionStorage.DataController.DocumentInstruments.StoreDocumentInstrument(documentInstruments)
 
                 'create data log entries for document audit log
                 'add to event log
-                InsertEventLogs(conDest, days, conLog.DocNumber, 1, 0)
+                InsertEventLogs(conDest, docId, conLog.DocNumber, EventSource.Document, EventType.Insert)
             End If
 
             'Event Logging
@@ -222,36 +221,36 @@ Partial Module modMain
                 ' with the caller, so clearing stops the same entries being stored again by the
                 ' flush at the end or by the next record.
                 For Each log In logs
-                    log.DocID = days
+                    log.DocID = docId
                 Next
                 ConversionStorage.DataController.ConversionLogProvider.StoreConversionLogs(logs)
                 logs.Clear()
             End If
 
             'create deaths record in DB with Deaths Departmenent Id
-            deathValidator.setDocID(days)
+            deathValidator.setDocID(docId)
             deathValidator.setRecordType(ConversionSections.Death.ToString, True, logs, conLog)
 
             'pickup deceased name from docNames
-            Dim tempName As String
+            Dim deceasedName As String
             If Not IsNothing(docNames) Then
                 ' Every death record is expected to have a deceased name entry, and a missing one
                 ' throws.
-                tempName = docNames(deathDeceasedName)
+                deceasedName = docNames(deathDeceasedName)
 
                 'there should only be one name type for Deaths
                 Dim partyValidator As New PartiesValidator
                 Dim typeOfParty As PartiesValidator.PartyType = PartyType.Grantor
 
-                partyValidator.setPartyName(tempName, True, logs, conLog)
+                partyValidator.setPartyName(deceasedName, True, logs, conLog)
                 ' The new party's sort order is one past the value GetPartySort returns for this
                 ' document and party type.
-                Dim partySort As Integer = GetPartySort(conDest, days, typeOfParty)
+                Dim partySort As Integer = GetPartySort(conDest, docId, typeOfParty)
                 partyValidator.setSortOrder(partySort + 1)
                 partyValidator.setPartyType(typeOfParty)
-                partyValidator.setDocID(days)
+                partyValidator.setDocID(docId)
 
-                Dim p As New ConversionStorage.Domain.Party
+                Dim p As ConversionStorage.Domain.Party
                 p = partyValidator.Validate()
 
                 If Not p Is Nothing Then
@@ -259,7 +258,7 @@ Partial Module modMain
                 End If
 
                 'pickup the names for deaths record
-                Dim name As String = tempName
+                Dim name As String = deceasedName
                 Dim firstName As String = ""
                 Dim middleName As String = ""
 
@@ -277,13 +276,13 @@ Partial Module modMain
                     firstName = firstName.Substring(0, firstName.IndexOf(" "))
                 End If
 
-                'log error if customer has more than 3 parts to the name
+                'log error if the deceased has more than 3 parts to the name
                 If (middleName.Contains(" ")) Then
                     Dim l As New ConversionStorage.Domain.ConversionLog
-                    l.DocID = days
+                    l.DocID = docId
                     l.DocNumber = docNumber
                     l.OriginalValue = String.Empty
-                    l.NewValue = tempName
+                    l.NewValue = deceasedName
                     l.Exception = "Deceased Name with more than 4 parts"
                     l.InnerException = String.Empty
                     l.Comment = "Deceased Name Issue"
@@ -301,10 +300,10 @@ Partial Module modMain
                     Dim errorMessage As String = docNames(errorMessageField)
 
                     Dim l As New ConversionStorage.Domain.ConversionLog
-                    l.DocID = days
+                    l.DocID = docId
                     l.DocNumber = docNumber
                     l.OriginalValue = String.Empty
-                    l.NewValue = tempName
+                    l.NewValue = deceasedName
                     l.Exception = errorMessage
                     l.InnerException = String.Empty
                     l.Comment = "Deceased Name Issue"
@@ -332,7 +331,7 @@ Partial Module modMain
                 End If
             Catch ex As Exception
                 Dim l As New ConversionStorage.Domain.ConversionLog
-                l.DocID = days
+                l.DocID = docId
                 l.DocNumber = docNumber
                 l.OriginalValue = String.Empty
                 l.NewValue = String.Empty
@@ -345,7 +344,7 @@ Partial Module modMain
             End Try
         Catch ex As Exception
             ' This path writes its log directly with DocID 0. Entries already collected in logs
-            ' are still flushed below with the current days value.
+            ' are still flushed below with the current docId value.
             WriteConversionLog(conLog.DocNumber, 0, String.Empty, String.Empty, ex.Message,
                                If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString),
                                "Exception occurred creating death record",
@@ -355,7 +354,7 @@ Partial Module modMain
         'Event Logging
         If logs.Any Then
             For Each log In logs
-                log.DocID = days
+                log.DocID = docId
             Next
             ConversionStorage.DataController.ConversionLogProvider.StoreConversionLogs(logs)
             logs.Clear()
@@ -419,7 +418,6 @@ Partial Module modMain
         Dim brandsMailback As Dictionary(Of String, Dictionary(Of String, String))
         brandsMailback = loadAddressData(conSrc, brandsMailbackTable, "Brand Addresses")
 
-        Dim totalTransacCount As Integer = 0 ' To be used for showing progress
         Dim daAdapter As New Odbc.OdbcDataAdapter
         Dim datCurrTrans As New DataTable
 
@@ -429,9 +427,8 @@ Partial Module modMain
         ' The whole table is filled only to count rows for the progress display. The records
         ' themselves are then read again through a separate reader on the same command.
         daAdapter.Fill(datCurrTrans)
-        totalTransacCount = datCurrTrans.Rows.Count
 
-        Dim status As New Status(totalTransacCount)
+        Dim status As New Status(datCurrTrans.Rows.Count)
 
         ' Next Get Brands Document Data, then loop through it and insert into destination
         odbcDataReader = commSrc.ExecuteReader
@@ -445,13 +442,12 @@ Partial Module modMain
             End If
 
             status.incrementCount()
-            status.UpdateStatus("Converting Brand Doc# " & FixDocumentNumbers(GetDataField(odbcDataReader, "DocNumber")), False)
+            status.UpdateStatus("Converting Brand Doc# " & FixDocumentNumbers(GetDataField(odbcDataReader, sDocNumberField)), False)
 
             Dim docImageLink As String
             docImageLink = GetDataField(odbcDataReader, docImageLinkField)
 
             Dim docAddress As Dictionary(Of String, String)
-            docAddress = New Dictionary(Of String, String)
 
             ' A doc image link missing from the mailback data throws here. The address is then set
             ' to Nothing, so ProcessBrands skips the return-to fields.
@@ -482,15 +478,12 @@ Partial Module modMain
         Dim documentValidator As New DocumentsValidator
 
         'get department and document attributes
-        Dim command As New Odbc.OdbcCommand
         Dim sqlCommand As New SqlClient.SqlCommand
-        command.Connection = conSrc
         sqlCommand.Connection = conDest
 
-        Dim attrValue As String 'this is for general purposes to hold the attribute value before setting in the document
-        Dim days As Integer = 0
+        Dim docId As Integer = 0
 
-        'Start designVal metadata records
+        'Start department metadata records
         Dim deptid As Integer = 0
 
         Try
@@ -500,12 +493,9 @@ Partial Module modMain
             documentValidator.setDepartmentID(deptid)
 
             Dim docNumber As String
-            docNumber = GetDataField(odbcDataReader, "DocNumber")
+            docNumber = GetDataField(odbcDataReader, sDocNumberField)
             docNumber = cleanText(docNumber, logs, conLog)
             docNumber = FixDocumentNumbers(docNumber)
-            conLog.DocNumber = docNumber
-            documentValidator.setDocNumber(docNumber)
-
             conLog.DocNumber = docNumber
             documentValidator.setDocNumber(docNumber)
 
@@ -530,10 +520,10 @@ Partial Module modMain
             Dim notes As String = GetDataField(odbcDataReader, docNotesField)
             documentValidator.setNotes(notes, logs, conLog)
 
-            documentValidator.setPages(ParseInteger(GetDataField(odbcDataReader, "NumPages"), "NumPages", True, 0, logs, conLog), True, logs, conLog)
+            documentValidator.setPages(ParseInteger(GetDataField(odbcDataReader, pagesField), "NumPages", True, 0, logs, conLog), True, logs, conLog)
 
             Dim docType As String
-            docType = GetDataField(odbcDataReader, "DocType")
+            docType = GetDataField(odbcDataReader, DocTypeCodeField)
             documentValidator.setInstrumentName(conDest, docType, True, logs, conLog)
 
             ' Return To
@@ -552,30 +542,29 @@ Partial Module modMain
             document = documentValidator.Validate(logs, conLog)
 
             If InsertDocRecord(conDest, document) > 0 Then
-                days = GetNewRecordID(conDest, "Documents")
+                docId = GetNewRecordID(conDest, "Documents")
 
-                Dim documentID As String = GetDataField(odbcDataReader, docImageLinkField)
+                Dim imageLink As String = GetDataField(odbcDataReader, docImageLinkField)
                 Dim key As New ConversionStorage.Domain.ConversionKey
-                key.DocID = days
-                key.DocumentID = documentID
+                key.DocID = docId
+                key.DocumentID = imageLink
                 key.Department = brandsSourceImageFolder
                 key.AttachmentID = String.Empty
                 ConversionStorage.DataController.ConversionKeyProvider.StoreConversionKey(key)
 
-                Dim documentInstruments As ConversionStorage.Domain.DocumentInstrument = documentValidator.ValidateDocInstrument(days)
+                Dim documentInstruments As ConversionStorage.Domain.DocumentInstrument = documentValidator.ValidateDocInstrument(docId)
                 ConversionStorage.DataController.DocumentInstruments.StoreDocumentInstrument(documentInstruments)
 
                 'create data log entries for document audit log
                 'add to event log
-                InsertEventLogs(conDest, days, conLog.DocNumber, 1, 0)
+                InsertEventLogs(conDest, docId, conLog.DocNumber, EventSource.Document, EventType.Insert)
 
                 'save animal type to custom field
                 Dim groupID As Integer = GetCustomeFieldGroupID(conDest, "BRANDS")
-                Dim fieldId As Integer = 0
-                fieldId = GetCustomFieldID(conDest, groupID, "ANIMAL TYPE")
+                Dim fieldId As Integer = GetCustomFieldID(conDest, groupID, "ANIMAL TYPE")
                 Dim cfv As New ConversionStorage.Domain.CustomFieldValue
                 cfv.FieldID = fieldId
-                cfv.DocID = days
+                cfv.DocID = docId
                 cfv.FieldValue = docType
                 ConversionStorage.DataController.CustomFieldValue.StoreCustomFieldValue(cfv)
             End If
@@ -583,14 +572,14 @@ Partial Module modMain
             'Event Logging
             If logs.Any Then
                 For Each log In logs
-                    log.DocID = days
+                    log.DocID = docId
                 Next
                 ConversionStorage.DataController.ConversionLogProvider.StoreConversionLogs(logs)
                 logs.Clear()
             End If
         Catch ex As Exception
             Dim l As New ConversionStorage.Domain.ConversionLog
-            l.DocID = days
+            l.DocID = docId
             l.DocNumber = conLog.DocNumber
             l.OriginalValue = String.Empty
             l.NewValue = String.Empty
@@ -605,7 +594,7 @@ Partial Module modMain
         'Event Logging
         If logs.Any Then
             For Each log In logs
-                log.DocID = days
+                log.DocID = docId
             Next
             ConversionStorage.DataController.ConversionLogProvider.StoreConversionLogs(logs)
             logs.Clear()
@@ -619,14 +608,12 @@ Partial Module modMain
                 Dim imageExists As String = GetDataField(odbcDataReader, imageExistsField)
 
                 If imageExists.StartsWith("Y") Then
-                    Dim imageId As String = GetDataField(odbcDataReader, docImageLinkField)
-
                     ProcessImages(odbcDataReader, conDest, sqlCommand, logs)
                 End If
             End If
         Catch ex As Exception
             Dim l As New ConversionStorage.Domain.ConversionLog
-            l.DocID = days
+            l.DocID = docId
             l.DocNumber = conLog.DocNumber
             l.OriginalValue = String.Empty
             l.NewValue = String.Empty
@@ -637,13 +624,12 @@ Partial Module modMain
             l.Type = EventType.Exception.ToString
             logs.Add(l)
         End Try
-        command.Dispose()
         sqlCommand.Dispose()
 
         'Event Logging
         If logs.Any Then
             For Each log In logs
-                log.DocID = days
+                log.DocID = docId
             Next
             ConversionStorage.DataController.ConversionLogProvider.StoreConversionLogs(logs)
             logs.Clear()
@@ -652,7 +638,7 @@ Partial Module modMain
 
 #End Region
 
-#Region "Tax Liens"
+#Region "Documents"
 
     Public Sub ConvertDocuments(ByVal conSrc As OleDb.OleDbConnection, ByVal conText As Odbc.OdbcConnection,
                                 ByVal conDest As SqlClient.SqlConnection)
@@ -665,7 +651,6 @@ Partial Module modMain
             displayMessage = "Updating Doc# "
         End If
 
-        Dim countTransaction As Integer = 0
         Dim CommSrc As New Odbc.OdbcCommand
         CommSrc.Connection = conText
         Dim daAdapter As New Odbc.OdbcDataAdapter
@@ -683,9 +668,8 @@ Partial Module modMain
         CommSrc.CommandText = sql
         daAdapter.SelectCommand = CommSrc
         daAdapter.Fill(datCurrTrans)
-        countTransaction = datCurrTrans.Rows.Count
 
-        Dim status As New Status(countTransaction)
+        Dim status As New Status(datCurrTrans.Rows.Count)
         odbcDataReader = CommSrc.ExecuteReader
 
         While odbcDataReader.Read
@@ -697,7 +681,7 @@ Partial Module modMain
             End If
 
             status.incrementCount()
-            status.UpdateStatus(displayMessage & FixDocumentNumbers(GetDataField(odbcDataReader, "DocNumber")), False)
+            status.UpdateStatus(displayMessage & FixDocumentNumbers(GetDataField(odbcDataReader, sDocNumberField)), False)
 
             'Insert document recorded information
             ProcessDocumentRecords(odbcDataReader, conDest, comm, logs, docAddresses)
