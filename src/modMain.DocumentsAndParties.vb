@@ -16,20 +16,16 @@ Partial Module modMain
     Public Sub ProcessDocumentRecords(ByVal odbcDataReader As Odbc.OdbcDataReader, ByVal conDest As SqlConnection, ByVal cmdDest As SqlCommand, ByVal logs As List(Of ConversionLog), ByVal instMap As Dictionary(Of String, String))
         Dim docValidator As New DocumentsValidator
 
-        Dim d As New ConversionLog
-        d.DocNumber = "Unknown"
-        d.ConversionSection = ConversionSections.Documents.ToString
+        Dim conLog As New ConversionLog
+        conLog.DocNumber = "Unknown"
+        conLog.ConversionSection = ConversionSections.Documents.ToString
 
         Dim docID As Integer
         Dim book, page, Volume, sPageLetter As String
 
         Dim sActionType As String = String.Empty
 
-        Dim sDocNumber As String = String.Empty
-        Dim sDocPages As String = String.Empty
         Dim fFee1, fFee2, fFee3, fFee4, fFee5, fTotalFee As Decimal
-
-        sActionType = String.Empty
 
         If frmMain.radAddDocs.Checked = True Then
             sActionType = "Add Records"
@@ -44,16 +40,16 @@ Partial Module modMain
             docValidator.setDepartmentID(nDepartmentID)
 
             'Get the Doc Number
-            Dim sDocNumber1 As String = "Unknown"
-            If String.IsNullOrEmpty("DocNumber") = False Then
-                sDocNumber1 = GetDataField(odbcDataReader, "DocNumber")
+            Dim sDocNumber As String = "Unknown"
+            If String.IsNullOrEmpty(sDocNumberField) = False Then
+                sDocNumber = GetDataField(odbcDataReader, sDocNumberField)
 
-                sDocNumber1 = FixDocumentNumbers(sDocNumber1)
+                sDocNumber = FixDocumentNumbers(sDocNumber)
 
-                d.DocNumber = sDocNumber1
-                sDocNumber1 = Cleaner.cleanText(sDocNumber1, logs, d)
+                conLog.DocNumber = sDocNumber
+                sDocNumber = Cleaner.cleanText(sDocNumber, logs, conLog)
 
-                docValidator.setDocNumber(sDocNumber1)
+                docValidator.setDocNumber(sDocNumber)
             End If
 
             'Get the recording date/time and set
@@ -61,31 +57,31 @@ Partial Module modMain
             Dim RecordTime As String = GetDataField(odbcDataReader, recordTimeField)
             ' Date and time are joined with a space to match DATE_TIME_FORMAT, e.g. "20030415" and
             ' "1432" give "20030415 1432".
-            Dim dTempRecordTime As Date = ParseDateTime(RecordDate & " " & RecordTime, DATE_TIME_FORMAT, "RecordingDateTime", True, Nothing, logs, d)
-            docValidator.setRecordingDateTime(dTempRecordTime, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, d)
+            Dim dTempRecordTime As Date = ParseDateTime(RecordDate & " " & RecordTime, DATE_TIME_FORMAT, "RecordingDateTime", True, Nothing, logs, conLog)
+            docValidator.setRecordingDateTime(dTempRecordTime, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, conLog)
 
             Dim dTempDocDate As Date
             Dim sInstrumentDate As String = GetDataField(odbcDataReader, documentDateField)
             ' An instrument date starting with 00000000 counts as absent, so the document date is
             ' left unset.
             If Not IsNothing(sInstrumentDate) And Not sInstrumentDate.StartsWith("00000000") Then
-                dTempDocDate = ParseDateTime(sInstrumentDate, DATE_FORMAT, "DocumentDate", True, Nothing, logs, d)
-                docValidator.setDocumentDate(dTempDocDate, True, logs, d)
+                dTempDocDate = ParseDateTime(sInstrumentDate, DATE_FORMAT, "DocumentDate", True, Nothing, logs, conLog)
+                docValidator.setDocumentDate(dTempDocDate, True, logs, conLog)
             End If
 
-            fFee1 = ParseDecimal(GetDataField(odbcDataReader, feeField1), feeField1, True, CDec(0), logs, d)
-            fFee2 = ParseDecimal(GetDataField(odbcDataReader, feeField2), feeField2, True, CDec(0), logs, d)
-            fFee3 = ParseDecimal(GetDataField(odbcDataReader, feeField3), feeField3, True, CDec(0), logs, d)
-            fFee4 = ParseDecimal(GetDataField(odbcDataReader, feeField4), feeField4, True, CDec(0), logs, d)
-            fFee5 = ParseDecimal(GetDataField(odbcDataReader, feeField5), feeField5, True, CDec(0), logs, d)
+            fFee1 = ParseDecimal(GetDataField(odbcDataReader, feeField1), feeField1, True, CDec(0), logs, conLog)
+            fFee2 = ParseDecimal(GetDataField(odbcDataReader, feeField2), feeField2, True, CDec(0), logs, conLog)
+            fFee3 = ParseDecimal(GetDataField(odbcDataReader, feeField3), feeField3, True, CDec(0), logs, conLog)
+            fFee4 = ParseDecimal(GetDataField(odbcDataReader, feeField4), feeField4, True, CDec(0), logs, conLog)
+            fFee5 = ParseDecimal(GetDataField(odbcDataReader, feeField5), feeField5, True, CDec(0), logs, conLog)
             ' Each unparsable fee falls back to 0, so the total still adds up, e.g. 10.00 + 2.50 +
             ' 0 + 0 + 1.00 = 13.50.
             fTotalFee = fFee1 + fFee2 + fFee3 + fFee4 + fFee5
-            docValidator.setFilingFee(fTotalFee, logs, d)
+            docValidator.setFilingFee(fTotalFee, logs, conLog)
 
-            docValidator.setConsideration(ParseDecimal(GetDataField(odbcDataReader, considerationField), considerationField, True, CDec(0), logs, d), True, logs, d)
+            docValidator.setConsideration(ParseDecimal(GetDataField(odbcDataReader, considerationField), considerationField, True, CDec(0), logs, conLog), True, logs, conLog)
 
-            docValidator.setInstrumentName(conDest, GetDataField(odbcDataReader, "DocType"), True, logs, d)
+            docValidator.setInstrumentName(conDest, GetDataField(odbcDataReader, DocTypeCodeField), True, logs, conLog)
 
             book = GetDataField(odbcDataReader, docBookField)
 
@@ -101,25 +97,25 @@ Partial Module modMain
             ' alone is not carried over.
             If (String.IsNullOrEmpty(Volume) = False) Or (String.IsNullOrEmpty(page) = False) Then
 
-                docValidator.setBook(book, logs, d)
+                docValidator.setBook(book, logs, conLog)
 
-                docValidator.setVolume(Volume, logs, d)
+                docValidator.setVolume(Volume, logs, conLog)
 
                 sPageLetter = GetDataField(odbcDataReader, docPageLetterField)
                 If String.IsNullOrEmpty(sPageLetter) = True Then
-                    docValidator.setPage(page, logs, d)
+                    docValidator.setPage(page, logs, conLog)
                 Else
                     ' The page letter is appended to the page, e.g. "123" and "A" give "123A".
-                    docValidator.setPage(page & sPageLetter, logs, d)
+                    docValidator.setPage(page & sPageLetter, logs, conLog)
                 End If
             End If
 
 
-            docValidator.setPages(ParseInteger(GetDataField(odbcDataReader, "NumPages"), "NumPages", True, CInt(0), logs, d), True, logs, d)
-            docValidator.setNotes(GetDataField(odbcDataReader, docNotesField), logs, d)
+            docValidator.setPages(ParseInteger(GetDataField(odbcDataReader, pagesField), "NumPages", True, 0, logs, conLog), True, logs, conLog)
+            docValidator.setNotes(GetDataField(odbcDataReader, docNotesField), logs, conLog)
 
             'processing validation
-            Dim doc As Domain.Document = docValidator.Validate(logs, d)
+            Dim doc As Domain.Document = docValidator.Validate(logs, conLog)
             Dim docInstrument As DocumentInstrument
 
             ' Receipts and fees use the fee from the validated document, not fTotalFee.
@@ -128,12 +124,12 @@ Partial Module modMain
             If sActionType = "Update Records" Then
                 ' In update mode a row with no matching document number in the department leaves
                 ' docID at 0, and nothing is changed or logged for it.
-                docID = GetDocID(conDest, sDocNumber1, nDepartmentID)
+                docID = GetDocID(conDest, sDocNumber, nDepartmentID)
                 If docID > 0 Then
                     Dim docInstrumentID As Integer
                     docInstrumentID = GetDocInstrumentID(conDest, docID)
 
-                    Dim existingDoc As Document = DataController.Documents.GetDocument(sDocNumber1, nDepartmentID)
+                    Dim existingDoc As Document = DataController.Documents.GetDocument(sDocNumber, nDepartmentID)
                     existingDoc = UpdateExistingDocFields(existingDoc, doc)
                     DataController.Documents.UpdateDocument(existingDoc)
 
@@ -201,7 +197,7 @@ Partial Module modMain
                     'data controller insert here(docInstrument)
                     DataController.DocumentInstruments.StoreDocumentInstrument(docInstrument)
 
-                    InsertEventLogs(conDest, docID, d.DocNumber, 1, 0)
+                    InsertEventLogs(conDest, docID, conLog.DocNumber, EventSource.Document, EventType.Insert)
 
                     If nTotalFee > 0 Then
                         ' insert data into fees table, if amount > 0
@@ -225,7 +221,7 @@ Partial Module modMain
 
         Catch ex As Exception
             ' Exceptions are written directly with document ID 0, not added to the shared list.
-            WriteConversionLog(0, d.DocNumber, sDocNumber, sDocPages, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), "Exception occurred creating document record", ConversionSections.Documents.ToString, EventType.Exception.ToString)
+            WriteConversionLog(0, conLog.DocNumber, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), "Exception occurred creating document record", ConversionSections.Documents.ToString, EventType.Exception.ToString)
         End Try
     End Sub
 
@@ -272,7 +268,7 @@ Partial Module modMain
             Else
                 st.incrementCount()
                 st.UpdateStatus("Updating Mailback doc " _
-                    & FixDocumentNumbers(GetDataField(drSrc, "DocNumber")), False)
+                    & FixDocumentNumbers(GetDataField(drSrc, sDocNumberField)), False)
 
                 ProcessMailback(drSrc, conDest, cmdDest, logs)
             End If
@@ -293,16 +289,14 @@ Done:
     Public Sub ProcessMailback(ByVal odbcDataReader As Odbc.OdbcDataReader, ByVal conDest As SqlConnection, ByVal cmdDest As SqlCommand, ByVal logs As List(Of ConversionLog))
         Dim docValidator As New DocumentsValidator
 
-        Dim d As New ConversionLog
-        d.DocNumber = "Unknown"
-        d.ConversionSection = ConversionSections.Documents.ToString
+        Dim conLog As New ConversionLog
+        conLog.DocNumber = "Unknown"
+        conLog.ConversionSection = ConversionSections.Documents.ToString
 
         Dim docID As Integer
-        Dim sDocPages As String = String.Empty
         Dim sDocImageLink As String
         Dim sDocNumber As String
-        Dim sDocDate As Date
-        Dim sDocAmount As String = String.Empty
+        Dim dRecordDate As Date
 
         Try
             Dim sDepartment As String = frmMain.cboDepartments.Text
@@ -318,27 +312,25 @@ Done:
             docID = GetKeyId(conDest, sDocImageLink)
             ' Fetch the Doc Number using Doc ID
             sDocNumber = GetDocNumber(conDest, docID, nDepartmentID)
-            d.DocNumber = sDocNumber
+            conLog.DocNumber = sDocNumber
             docValidator.setDocNumber(sDocNumber)
 
             ' Mailback rows have no recording date; a fixed 18000101 is given to the validator,
             ' and since only the return fields are copied below, it is not written to the existing
             ' document.
-            sDocDate = ParseDateTime(DEFAULT_DATE, DATE_FORMAT, "FakeDate")
-            docValidator.setRecordingDateTime(sDocDate, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, d)
+            dRecordDate = ParseDateTime(DEFAULT_DATE, DATE_FORMAT, "FakeDate")
+            docValidator.setRecordingDateTime(dRecordDate, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, conLog)
 
             'Get the other fields
             If docID > 0 Then
-                docValidator.setReturnTo(GetDataField(odbcDataReader, returnToField), True, logs, d)
-                docValidator.setReturnAdd1(GetDataField(odbcDataReader, returnAdd1Field), True, logs, d)
-                docValidator.setReturnAdd2(GetDataField(odbcDataReader, returnAdd2Field), True, logs, d)
-                docValidator.setReturnCity(GetDataField(odbcDataReader, returnCityField), True, logs, d)
-                docValidator.setReturnState(GetDataField(odbcDataReader, returnStateField), True, logs, d)
-                docValidator.setReturnZip(GetDataField(odbcDataReader, returnZipField), True, logs, d)
+                docValidator.setReturnTo(GetDataField(odbcDataReader, returnToField), True, logs, conLog)
+                docValidator.setReturnAdd1(GetDataField(odbcDataReader, returnAdd1Field), True, logs, conLog)
+                docValidator.setReturnAdd2(GetDataField(odbcDataReader, returnAdd2Field), True, logs, conLog)
+                docValidator.setReturnCity(GetDataField(odbcDataReader, returnCityField), True, logs, conLog)
+                docValidator.setReturnState(GetDataField(odbcDataReader, returnStateField), True, logs, conLog)
+                docValidator.setReturnZip(GetDataField(odbcDataReader, returnZipField), True, logs, conLog)
 
-                Dim doc As Document = docValidator.Validate(logs, d)
-
-                Dim instID As Integer = GetDocInstrumentID(conDest, docID)
+                Dim doc As Document = docValidator.Validate(logs, conLog)
 
                 'Data Controller
                 Dim existingDoc As Document = DataController.Documents.GetDocument(sDocNumber, nDepartmentID)
@@ -355,7 +347,7 @@ Done:
             Else
                 ' The image link is logged as the original value so the unmatched row can be
                 ' traced.
-                ConversionLogWriter.logErrorMessages("DocumentID", EventType.Invalid_Entry.ToString.Replace("_", " "), "Couldn't Find Existing Doc", "An Existing Record could not be found to be updated ", sDocImageLink, CStr(nDepartmentID), logs, d)
+                ConversionLogWriter.logErrorMessages("DocumentID", EventType.Invalid_Entry.ToString.Replace("_", " "), "Couldn't Find Existing Doc", "An Existing Record could not be found to be updated ", sDocImageLink, CStr(nDepartmentID), logs, conLog)
             End If
 
             If logs.Any Then
@@ -367,7 +359,7 @@ Done:
             End If
 
         Catch ex As Exception
-            WriteConversionLog(0, d.DocNumber, sDocPages, sDocAmount, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), "Exception occurred updating document record", ConversionSections.Documents.ToString, EventType.Exception.ToString)
+            WriteConversionLog(0, conLog.DocNumber, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), "Exception occurred updating document record", ConversionSections.Documents.ToString, EventType.Exception.ToString)
         End Try
     End Sub
 
@@ -446,8 +438,8 @@ Done:
     Public Sub ProcessDocumentParties(ByVal odbcDataReader As Odbc.OdbcDataReader, ByVal conDest As SqlClient.SqlConnection, ByVal status As Status, ByVal logs As List(Of ConversionLog))
         Dim partyValidator As New PartiesValidator
 
-        Dim d As New ConversionLog
-        d.ConversionSection = ConversionSections.Parties.ToString
+        Dim conLog As New ConversionLog
+        conLog.ConversionSection = ConversionSections.Parties.ToString
 
         Dim nDocID As Integer = 0
 
@@ -462,7 +454,7 @@ Done:
                 Dim sDocNumber As String = GetDocNumber(conDest, nDocID, nDepartmentID)
 
                 If Not String.IsNullOrEmpty(sDocNumber) Then
-                    d.DocNumber = sDocNumber
+                    conLog.DocNumber = sDocNumber
                 End If
 
                 Dim partyType As String = GetDataField(odbcDataReader, sPartyTypeField)
@@ -475,10 +467,7 @@ Done:
                     ePartyType = PartiesValidator.PartyType.Grantee
                 End If
 
-                Dim sTemp1 As String = String.Empty
-                Dim sTemp2 As String = String.Empty
-
-                partyValidator.setPartyName(GetDataField(odbcDataReader, sPartyNameField), True, logs, d)
+                partyValidator.setPartyName(GetDataField(odbcDataReader, sPartyNameField), True, logs, conLog)
 
                 Dim nSort As Integer
                 ' The new party goes one after the value GetPartySort returns for this document
@@ -488,15 +477,15 @@ Done:
                 partyValidator.setPartyType(ePartyType)
                 partyValidator.setDocID(nDocID)
 
-                Dim nParty As New Domain.Party
-                nParty = partyValidator.Validate()
+                Dim party As Domain.Party
+                party = partyValidator.Validate()
                 status.UpdateStatus("Converting doc parties for doc " & sDocNumber, False)
 
                 ' Validate can return Nothing; that row is skipped without storing a party.
-                If nParty Is Nothing Then
+                If party Is Nothing Then
                 Else
                     'Data Controller
-                    DataController.Parties.StoreParty(nParty)
+                    DataController.Parties.StoreParty(party)
                 End If
             End If
 
@@ -505,7 +494,7 @@ Done:
             ' below with the document ID.
             Dim errLog As New Domain.ConversionLog
             errLog.DocID = nDocID
-            errLog.DocNumber = d.DocNumber
+            errLog.DocNumber = conLog.DocNumber
             errLog.OriginalValue = String.Empty
             errLog.NewValue = String.Empty
             errLog.Exception = ex.Message
@@ -579,8 +568,8 @@ Done:
     Public Sub ProcessBrandParties(ByVal odbcDataReader As Odbc.OdbcDataReader, ByVal conDest As SqlClient.SqlConnection, ByVal status As Status, ByVal logs As List(Of ConversionLog))
         Dim partyValidator As New PartiesValidator
 
-        Dim d As New ConversionLog
-        d.ConversionSection = ConversionSections.Parties.ToString
+        Dim conLog As New ConversionLog
+        conLog.ConversionSection = ConversionSections.Parties.ToString
 
         Dim nDocID As Integer = 0
 
@@ -596,7 +585,7 @@ Done:
                 Dim sDocNumber As String = GetDocNumber(conDest, nDocID, nDepartmentID)
 
                 If Not String.IsNullOrEmpty(sDocNumber) Then
-                    d.DocNumber = sDocNumber
+                    conLog.DocNumber = sDocNumber
                 End If
 
                 Dim partyType As String = GetDataField(odbcDataReader, sPartyTypeField)
@@ -608,10 +597,7 @@ Done:
                     ePartyType = PartiesValidator.PartyType.Grantee
                 End If
 
-                Dim sTemp1 As String = String.Empty
-                Dim sTemp2 As String = String.Empty
-
-                partyValidator.setPartyName(GetDataField(odbcDataReader, sPartyNameField), True, logs, d)
+                partyValidator.setPartyName(GetDataField(odbcDataReader, sPartyNameField), True, logs, conLog)
 
                 Dim nSort As Integer
                 nSort = GetPartySort(conDest, nDocID, ePartyType)
@@ -619,22 +605,22 @@ Done:
                 partyValidator.setPartyType(ePartyType)
                 partyValidator.setDocID(nDocID)
 
-                Dim nParty As New Domain.Party
-                nParty = partyValidator.Validate()
+                Dim party As Domain.Party
+                party = partyValidator.Validate()
 
                 status.UpdateStatus("Converting brand parties for doc " & sDocNumber, False)
 
-                If nParty Is Nothing Then
+                If party Is Nothing Then
                 Else
                     'Data Controller
-                    DataController.Parties.StoreParty(nParty)
+                    DataController.Parties.StoreParty(party)
                 End If
             End If
 
         Catch ex As Exception
             Dim errLog As New Domain.ConversionLog
             errLog.DocID = nDocID
-            errLog.DocNumber = d.DocNumber
+            errLog.DocNumber = conLog.DocNumber
             errLog.OriginalValue = String.Empty
             errLog.NewValue = String.Empty
             errLog.Exception = ex.Message
