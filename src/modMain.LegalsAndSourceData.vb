@@ -75,8 +75,7 @@ Partial Module modMain
       Dim errorLogs As New List(Of ConversionStorage.Domain.ConversionLog)
 
       ' The brackets are needed because the table name contains a dot.
-      Dim orders As String = "SELECT * FROM [Brands_PRPG.TXT]"
-      cmd.CommandText = orders
+      cmd.CommandText = "SELECT * FROM [Brands_PRPG.TXT]"
       da.SelectCommand = cmd
       ' Fill runs the query once just to count rows for the progress total. ExecuteReader then
       ' runs it a second time for the real pass.
@@ -85,8 +84,8 @@ Partial Module modMain
       Dim totRows As Integer = dtSource.Rows.Count
       Dim myStatus As New Status(totRows)
 
-      Dim orderRows As OdbcDataReader = cmd.ExecuteReader()
-      While (orderRows.Read())
+      Dim rows As OdbcDataReader = cmd.ExecuteReader()
+      While (rows.Read())
          ' Cancellation is checked once per row, before that row is handled. A cancel stops the
          ' loop and leaves earlier records stored.
          If frmMain.CheckBoxCencel.Checked = True Then
@@ -95,10 +94,10 @@ Partial Module modMain
          Else
             myStatus.incrementCount()
          End If
-         ProcessBrandLegalRecords(orderRows, conDest, myStatus)
+         ProcessBrandLegalRecords(rows, conDest, myStatus)
       End While
 
-      orderRows.Close()
+      rows.Close()
       cmd.Dispose()
       cmdDest.Dispose()
 
@@ -181,8 +180,7 @@ Partial Module modMain
 
       ' The table name is joined into the SQL as it stands. It must be a valid table reference as
       ' written, bracketed if it contains a dot as in the brands query.
-      Dim orders As String = "SELECT * FROM " & mailbackTableName
-      cmd.CommandText = orders
+      cmd.CommandText = "SELECT * FROM " & mailbackTableName
       da.SelectCommand = cmd
       da.Fill(dtSource)
 
@@ -232,8 +230,7 @@ Partial Module modMain
       Dim da As New OdbcDataAdapter
       Dim dtSource As New DataTable
 
-      Dim orders As String = "SELECT * FROM " & nameTable
-      cmd.CommandText = orders
+      cmd.CommandText = "SELECT * FROM " & nameTable
       da.SelectCommand = cmd
       da.Fill(dtSource)
 
@@ -241,7 +238,7 @@ Partial Module modMain
       Dim myStatus As New Status(totRows)
 
       Dim rows As OdbcDataReader = cmd.ExecuteReader()
-      Dim lastDocID As String = ""
+      Dim lastDocImageLink As String = ""
       Dim grooms As String = ""
       Dim brides As String = ""
       Dim others As String = ""
@@ -259,16 +256,16 @@ Partial Module modMain
          docImageLink = GetDataField(rows, docImageLinkField)
          ' Rows are grouped by DocImageLink in the order they are read, so all rows of one
          ' document must be adjacent. If a link shows up again later, it is added a second time
-         ' and Dictionary.Add throws. The empty lastDocID test stops the first row from flushing
+         ' and Dictionary.Add throws. The empty lastDocImageLink test stops the first row from flushing
          ' an empty group.
-         If docImageLink.Equals(lastDocID) = False And Not lastDocID.Equals("") Then
+         If docImageLink.Equals(lastDocImageLink) = False And Not lastDocImageLink.Equals("") Then
             data = New Dictionary(Of String, String)
             data.Add(groomNameType, grooms)
             data.Add(brideNameType, brides)
             If others.Equals("") = False Then
                data.Add(otherNameType, others)
             End If
-            returnData.Add(lastDocID, data)
+            returnData.Add(lastDocImageLink, data)
             grooms = ""
             brides = ""
             others = ""
@@ -289,7 +286,7 @@ Partial Module modMain
                others = partyName
             End If
          End If
-         lastDocID = docImageLink
+         lastDocImageLink = docImageLink
          myStatus.UpdateStatus("Loading " & dataType, False)
       End While
       ' The last group is kept only when it has a groom name. After a cancel, the partly read
@@ -301,7 +298,7 @@ Partial Module modMain
          If others.Equals("") = False Then
             data.Add(otherNameType, others)
          End If
-         returnData.Add(lastDocID, data)
+         returnData.Add(lastDocImageLink, data)
       End If
       rows.Close()
       cmd.Dispose()
@@ -322,8 +319,7 @@ Partial Module modMain
       Dim log As ConversionStorage.Domain.ConversionLog = New ConversionStorage.Domain.ConversionLog
       log.DocNumber = "Unknown"
       log.ConversionSection = GlobalMethods.ConversionSections.Birth.ToString
-      Dim orders As String = "SELECT * FROM " & nameTable
-      cmd.CommandText = orders
+      cmd.CommandText = "SELECT * FROM " & nameTable
       da.SelectCommand = cmd
       da.Fill(dtSource)
 
@@ -331,7 +327,7 @@ Partial Module modMain
       Dim myStatus As New Status(totRows)
 
       Dim rows As OdbcDataReader = cmd.ExecuteReader()
-      Dim lastDocID As String = ""
+      Dim lastDocImageLink As String = ""
       Dim child As String = ""
       Dim father As String = ""
       Dim mother As String = ""
@@ -348,7 +344,7 @@ Partial Module modMain
          Dim partyType As String = GetDataField(rows, sPartyTypeField)
          Dim partyName As String = GetDataField(rows, sPartyNameField)
          docImageLink = GetDataField(rows, docImageLinkField)
-         If docImageLink.Equals(lastDocID) = False And Not lastDocID.Equals("") Then
+         If docImageLink.Equals(lastDocImageLink) = False And Not lastDocImageLink.Equals("") Then
             data = New Dictionary(Of String, String)
             data.Add(birthChildName, child)
             data.Add(birthFatherName, father)
@@ -356,7 +352,7 @@ Partial Module modMain
             If errorMessage.Equals("") = False Then
                data.Add(errorMessageField, errorMessage)
             End If
-            returnData.Add(lastDocID, data)
+            returnData.Add(lastDocImageLink, data)
             child = ""
             father = ""
             mother = ""
@@ -407,7 +403,7 @@ Partial Module modMain
                End If
             End If
          End If
-         lastDocID = docImageLink
+         lastDocImageLink = docImageLink
          myStatus.UpdateStatus("Loading " & dataType, False)
       End While
       ' The flush rule is the same as in the loop, but the final group is kept only when a child
@@ -420,7 +416,7 @@ Partial Module modMain
          If errorMessage.Equals("") = False Then
             data.Add(errorMessageField, errorMessage)
          End If
-         returnData.Add(lastDocID, data)
+         returnData.Add(lastDocImageLink, data)
       End If
       rows.Close()
       cmd.Dispose()
@@ -437,8 +433,7 @@ Partial Module modMain
       Dim log As ConversionStorage.Domain.ConversionLog = New ConversionStorage.Domain.ConversionLog
       log.DocNumber = "Unknown"
       log.ConversionSection = GlobalMethods.ConversionSections.Birth.ToString
-      Dim orders As String = "SELECT * FROM " & nameTable
-      cmd.CommandText = orders
+      cmd.CommandText = "SELECT * FROM " & nameTable
       da.SelectCommand = cmd
       da.Fill(dtSource)
 
@@ -497,8 +492,7 @@ Partial Module modMain
       Dim log As ConversionStorage.Domain.ConversionLog = New ConversionStorage.Domain.ConversionLog
       log.DocNumber = "Unknown"
       log.ConversionSection = GlobalMethods.ConversionSections.Death.ToString
-      Dim orders As String = "SELECT * FROM " & nameTable
-      cmd.CommandText = orders
+      cmd.CommandText = "SELECT * FROM " & nameTable
       da.SelectCommand = cmd
       da.Fill(dtSource)
 
@@ -569,8 +563,7 @@ Partial Module modMain
       Dim log As ConversionStorage.Domain.ConversionLog = New ConversionStorage.Domain.ConversionLog
       log.DocNumber = "Unknown"
       log.ConversionSection = GlobalMethods.ConversionSections.Birth.ToString
-      Dim orders As String = "SELECT * FROM " & nameTable
-      cmd.CommandText = orders
+      cmd.CommandText = "SELECT * FROM " & nameTable
       da.SelectCommand = cmd
       da.Fill(dtSource)
 
@@ -584,7 +577,7 @@ Partial Module modMain
       Dim legalNewName As String = ""
       legalCity = ""
       Dim legalBirthDate As String = ""
-      Dim legalAddFiled As String = ""
+      Dim legalAmendFiled As String = ""
       Dim legalAmendVol As String = ""
       Dim legalAmendPage As String = ""
       While (rows.Read())
@@ -600,7 +593,7 @@ Partial Module modMain
          legalBirthDate = GetDataField(rows, deathBirthDate)
          legalState = GetDataField(rows, deathState)
          legalCity = GetDataField(rows, deathCity)
-         legalAddFiled = GetDataField(rows, deathAmendmentFiled)
+         legalAmendFiled = GetDataField(rows, deathAmendmentFiled)
          legalAmendVol = GetDataField(rows, deathAmendmentVol)
          legalAmendPage = GetDataField(rows, deathAmendmentPage)
          Dim docImageLink As String = GetDataField(rows, docImageLinkField)
@@ -611,7 +604,7 @@ Partial Module modMain
          data.Add(deathBirthDate, legalBirthDate)
          data.Add(deathState, legalState)
          data.Add(deathCity, legalCity)
-         data.Add(deathAmendmentFiled, legalAddFiled)
+         data.Add(deathAmendmentFiled, legalAmendFiled)
          data.Add(deathAmendmentVol, legalAmendVol)
          data.Add(deathAmendmentPage, legalAmendPage)
          ' One row per link is expected; a repeated link throws here and ends the load.
