@@ -52,14 +52,14 @@ Partial Module modMain
         '      whether or not to add an additional backward slash to the path.  The backwards slash is significant
         '      to denote a path in windows
         Dim imageSourcePathTemp As String = My.Forms.frmMain.txtSrcImages.Text & String.Empty
-        Dim iSourcePathLength As Integer
+        Dim iAppendSeparator As Integer
 
         ' The result is 1 only when a non-empty path lacks a trailing backslash. An empty path
         ' stays empty, so the image folder resolves to the relative "Marriages".
-        iSourcePathLength = If(String.IsNullOrEmpty(imageSourcePathTemp) OrElse imageSourcePathTemp.EndsWith("\"), 0, 1)
+        iAppendSeparator = If(String.IsNullOrEmpty(imageSourcePathTemp) OrElse imageSourcePathTemp.EndsWith("\"), 0, 1)
 
         ' A non-zero Integer is read as True here, so 1 appends the separator.
-        If iSourcePathLength Then
+        If iAppendSeparator Then
             imageSourcePathTemp &= "\"
         End If
 
@@ -92,8 +92,7 @@ Partial Module modMain
         ' The DataTable is only used to get the row total for the status form.
         da.Fill(tblMarriages)
 
-        Dim intTotalCount As Integer = tblMarriages.Rows.Count
-        Dim statusFrm As New Status(intTotalCount)
+        Dim statusFrm As New Status(tblMarriages.Rows.Count)
         Dim odRead As OdbcDataReader
         ' This runs the same SELECT a second time on cmdSrc, and the rows are streamed from this
         ' reader.
@@ -158,7 +157,7 @@ Partial Module modMain
     Public Sub ProcessMarriageLicense(ByVal odbcDataReader As OdbcDataReader, ByVal conDest As SqlConnection, ByVal convertingImages As Boolean, _
                                       ByVal logs As List(Of Domain.ConversionLog), ByVal docAddresses As Dictionary(Of String, String), ByVal docNames As Dictionary(Of String, String))
 
-        Dim dValidator As New MarriageLicensesValidator
+        Dim licenseValidator As New MarriageLicensesValidator
         Dim doc_id As Integer = 0
 
         Dim clsLog As New Domain.ConversionLog
@@ -213,7 +212,7 @@ Partial Module modMain
             '----- Get Document Instrument Name
             dvValidator.setInstrumentName(conDest, _
                                       GetDataField(odbcDataReader, _
-                                                   "DocType"), _
+                                                   DocTypeCodeField), _
                                       True, _
                                       logs, _
                                       clsLog)
@@ -225,7 +224,7 @@ Partial Module modMain
             ' Cleaning runs before FixDocumentNumbers, so the fix works on the cleaned text.
             docNumber = Cleaner.cleanText(dirtyDocNum, logs, clsLog)
             docNumber = FixDocumentNumbers(docNumber)
-            dValidator.setLicenseNumber(docNumber)
+            licenseValidator.setLicenseNumber(docNumber)
             clsLog.DocNumber = docNumber
             dvValidator.setDocNumber(docNumber)
             ' Kept outside the Try so the outer Catch can still log which license failed.
@@ -249,7 +248,7 @@ Partial Module modMain
                                                 logs, _
                                                 clsLog)
 
-            dValidator.setRecordedDate(applicationDateTime, _
+            licenseValidator.setRecordedDate(applicationDateTime, _
                                        DATE_TIME_FORMAT, _
                                        DEFAULT_DATE, _
                                        True, logs, _
@@ -262,7 +261,7 @@ Partial Module modMain
                                        True, logs, _
                                        clsLog)
 
-            dValidator.setApplicationDate(applicationDateTime, _
+            licenseValidator.setApplicationDate(applicationDateTime, _
                                        DATE_TIME_FORMAT, _
                                        DEFAULT_DATE, _
                                        True, logs, _
@@ -282,7 +281,7 @@ Partial Module modMain
                                                  logs, _
                                                  clsLog)
                 dvValidator.setDocumentDate(marriageDateTime, True, logs, clsLog)
-                dValidator.setMarrigeDate(marriageDateTime, _
+                licenseValidator.setMarrigeDate(marriageDateTime, _
                                            DATE_TIME_FORMAT, _
                                            DEFAULT_DATE, _
                                            True, logs, _
@@ -321,7 +320,7 @@ Partial Module modMain
 
             '----- Get Number of Pages
             dvValidator.setPages(ParseInteger(GetDataField(odbcDataReader, _
-                                                    "NumPages"), _
+                                                    pagesField), _
                                        "NumPages", _
                                        True, _
                                        0, _
@@ -335,12 +334,12 @@ Partial Module modMain
                 dvValidator.setReturnTo(docAddresses.Item(returnToField), True, logs, clsLog)
 
                 dvValidator.setReturnAdd1(docAddresses.Item(returnAdd1Field), True, logs, clsLog)
-                dValidator.setMailToStreet(docAddresses.Item(returnAdd1Field), True, logs, clsLog)
+                licenseValidator.setMailToStreet(docAddresses.Item(returnAdd1Field), True, logs, clsLog)
 
                 dvValidator.setReturnAdd2(docAddresses.Item(returnAdd2Field), True, logs, clsLog)
 
                 dvValidator.setReturnCity(docAddresses.Item(returnCityField), True, logs, clsLog)
-                dValidator.setMailToCity(docAddresses.Item(returnCityField), True, logs, clsLog)
+                licenseValidator.setMailToCity(docAddresses.Item(returnCityField), True, logs, clsLog)
 
                 Dim sState As String = docAddresses.Item(returnStateField)
 
@@ -349,12 +348,12 @@ Partial Module modMain
                     dvValidator.setReturnState(sState, True, logs, clsLog)
                     ' The document gets the state text, while the license gets the state ID looked
                     ' up in the destination.
-                    dValidator.setMailToState(GetStateID(conDest, sState), conDest, logs, clsLog)
+                    licenseValidator.setMailToState(GetStateID(conDest, sState), conDest, logs, clsLog)
 
                 End If
 
                 dvValidator.setReturnZip(docAddresses.Item(returnZipField), True, logs, clsLog)
-                dValidator.setMailToZip(docAddresses.Item(returnZipField), True, logs, clsLog)
+                licenseValidator.setMailToZip(docAddresses.Item(returnZipField), True, logs, clsLog)
 
             End If
 
@@ -380,7 +379,7 @@ Partial Module modMain
                 Dim conversionKey As New Domain.ConversionKey
                 conversionKey.DocID = doc_id
                 conversionKey.DocumentID = documentImageId
-                conversionKey.Department = "Marriage"
+                conversionKey.Department = deptName
                 conversionKey.AttachmentID = String.Empty
                 ConversionKeyProvider.StoreConversionKey(conversionKey)
 
@@ -388,8 +387,8 @@ Partial Module modMain
                 Dim docInstrument As Domain.DocumentInstrument = dvValidator.ValidateDocInstrument(doc_id)
                 DocumentInstruments.StoreDocumentInstrument(docInstrument)
 
-                InsertEventLogs(conDest, doc_id, clsLog.DocNumber, 1, 0)
-                dValidator.setDocID(doc_id)
+                InsertEventLogs(conDest, doc_id, clsLog.DocNumber, EventSource.Document, EventType.Insert)
+                licenseValidator.setDocID(doc_id)
 
             End If
 
@@ -408,7 +407,7 @@ Partial Module modMain
             Dim dMarr As New Domain.MarriageLicense
             ' The license is stored even when doc_id is 0, and in that case its DocID is left
             ' unset.
-            dMarr = dValidator.Validate()
+            dMarr = licenseValidator.Validate()
 
             Dim marriages As New List(Of Domain.MarriageLicense)
             marriages.Add(dMarr)
@@ -684,7 +683,7 @@ Partial Module modMain
 
         Try
 
-            Dim marriageParties As List(Of Domain.MarriageWitness) = New List(Of Domain.MarriageWitness)
+            Dim marriageWitnesses As List(Of Domain.MarriageWitness) = New List(Of Domain.MarriageWitness)
             Dim witnessOneValidator As MarriageWitnessesValidator
 
             Dim witnessOne As Domain.MarriageWitness
@@ -699,41 +698,40 @@ Partial Module modMain
             witnessOneValidator.setCity(GetDataField(dr, marriageWitness1CityField), True, logs, logTemplate)
             witnessOneValidator.setState(GetDataField(dr, marriageWitness1StateField), True, logs, logTemplate)
             witnessOneValidator.setZip(GetDataField(dr, marriageWitness1ZipField), True, logs, logTemplate)
-            witnessOne = New Domain.MarriageWitness
             witnessOne = witnessOneValidator.Validate()
-            If Not IsNothing(witnessOne) Then marriageParties.Add(witnessOne)
+            If Not IsNothing(witnessOne) Then marriageWitnesses.Add(witnessOne)
 
-            '----- "vp-validator" are the variables for WitnessTwo
+            '----- witnessTwoValidator takes the WitnessTwo variables
 
-            Dim v_pValidator As New MarriageWitnessesValidator
-            v_pValidator.setLicenseID(licenseId)
-            v_pValidator.setWitnessType(MarriageWitnessesValidator.Type.None)
-            v_pValidator.setFullName(GetDataField(dr, marriageWitness2NameField), True, logs, logTemplate)
-            v_pValidator.setStreet(GetDataField(dr, marriageWitness2AddressField), True, logs, logTemplate)
-            v_pValidator.setCity(GetDataField(dr, marriageWitness2CityField), True, logs, logTemplate)
-            v_pValidator.setState(GetDataField(dr, marriageWitness2StateField), True, logs, logTemplate)
-            v_pValidator.setZip(GetDataField(dr, marriageWitness2ZipField), True, logs, logTemplate)
+            Dim witnessTwoValidator As New MarriageWitnessesValidator
+            witnessTwoValidator.setLicenseID(licenseId)
+            witnessTwoValidator.setWitnessType(MarriageWitnessesValidator.Type.None)
+            witnessTwoValidator.setFullName(GetDataField(dr, marriageWitness2NameField), True, logs, logTemplate)
+            witnessTwoValidator.setStreet(GetDataField(dr, marriageWitness2AddressField), True, logs, logTemplate)
+            witnessTwoValidator.setCity(GetDataField(dr, marriageWitness2CityField), True, logs, logTemplate)
+            witnessTwoValidator.setState(GetDataField(dr, marriageWitness2StateField), True, logs, logTemplate)
+            witnessTwoValidator.setZip(GetDataField(dr, marriageWitness2ZipField), True, logs, logTemplate)
             witnessTwo = New Domain.MarriageWitness
-            witnessTwo = v_pValidator.Validate()
-            If Not IsNothing(witnessTwo) Then marriageParties.Add(witnessTwo)
+            witnessTwo = witnessTwoValidator.Validate()
+            If Not IsNothing(witnessTwo) Then marriageWitnesses.Add(witnessTwo)
 
-            '----- vp-validator2 relates to the OFFICIENT variables
+            '----- officientValidator takes the OFFICIENT variables
 
-            Dim vp_Validator2 As New MarriageWitnessesValidator
-            vp_Validator2.setLicenseID(licenseId)
-            vp_Validator2.setWitnessType(MarriageWitnessesValidator.Type.Officient)
-            vp_Validator2.setFullName(GetDataField(dr, marriageOfficientNameField), True, logs, logTemplate)
-            vp_Validator2.setStreet(GetDataField(dr, marriageOfficientAddressField), True, logs, logTemplate)
-            vp_Validator2.setCity(GetDataField(dr, marriageOfficientCityField), True, logs, logTemplate)
-            vp_Validator2.setState(GetDataField(dr, marriageOfficientStateField), True, logs, logTemplate)
-            vp_Validator2.setZip(GetDataField(dr, marriageOfficientZipField), True, logs, logTemplate)
-            vp_Validator2.setTitle(GetDataField(dr, marriageOfficientTitleField), True, logs, logTemplate)
+            Dim officientValidator As New MarriageWitnessesValidator
+            officientValidator.setLicenseID(licenseId)
+            officientValidator.setWitnessType(MarriageWitnessesValidator.Type.Officient)
+            officientValidator.setFullName(GetDataField(dr, marriageOfficientNameField), True, logs, logTemplate)
+            officientValidator.setStreet(GetDataField(dr, marriageOfficientAddressField), True, logs, logTemplate)
+            officientValidator.setCity(GetDataField(dr, marriageOfficientCityField), True, logs, logTemplate)
+            officientValidator.setState(GetDataField(dr, marriageOfficientStateField), True, logs, logTemplate)
+            officientValidator.setZip(GetDataField(dr, marriageOfficientZipField), True, logs, logTemplate)
+            officientValidator.setTitle(GetDataField(dr, marriageOfficientTitleField), True, logs, logTemplate)
             officient = New Domain.MarriageWitness
-            officient = vp_Validator2.Validate()
-            If Not IsNothing(officient) Then marriageParties.Add(officient)
+            officient = officientValidator.Validate()
+            If Not IsNothing(officient) Then marriageWitnesses.Add(officient)
 
-            If marriageParties.Any() Then
-                MarriageWitness.StoreMarriageWitnesses(marriageParties)
+            If marriageWitnesses.Any() Then
+                MarriageWitness.StoreMarriageWitnesses(marriageWitnesses)
             End If
 
         Catch ex As Exception
