@@ -307,23 +307,23 @@ Partial Module modMain
     ''' images. The copy mode and both paths are fixed once, before the loop.
     ''' </summary>
     Public Sub ConvertImages(ByVal conSrc As Odbc.OdbcConnection, ByVal conDest As SqlClient.SqlConnection)
-        Dim cmdPipeline As OdbcCommand = New OdbcCommand
+        Dim cmdSrc As OdbcCommand = New OdbcCommand
         Dim cmdDest As SqlCommand = New SqlCommand()
         Dim iCount As Integer
         Dim dtDocs As DataTable = New DataTable()
         Dim da As OdbcDataAdapter = New OdbcDataAdapter()
         Dim logs As New List(Of ConversionLog)
-        Dim drPipeline As Odbc.OdbcDataReader
-        cmdPipeline.Connection = conSrc
+        Dim drSrc As Odbc.OdbcDataReader
+        cmdSrc.Connection = conSrc
         cmdDest.Connection = conDest
         mWarning = False
 
         ' Concatenating String.Empty turns a Nothing value into "". A trailing backslash is added
         ' only when the path is non-empty.
-        Dim iSource As String = frmMain.txtSrcImages.Text & String.Empty
-        If Not String.IsNullOrEmpty(iSource) AndAlso Not iSource.EndsWith("\") Then iSource &= "\"
+        Dim sourceRoot As String = frmMain.txtSrcImages.Text & String.Empty
+        If Not String.IsNullOrEmpty(sourceRoot) AndAlso Not sourceRoot.EndsWith("\") Then sourceRoot &= "\"
         ' Example: "D:\Src" becomes "D:\Src\Real Property".
-        imageSourcePath = iSource & realPropertySourceImageFolder
+        imageSourcePath = sourceRoot & realPropertySourceImageFolder
         ' When neither the move option nor the copy-skip option is checked, existing targets are
         ' overwritten.
         If frmMain.radMove.Checked Then
@@ -340,33 +340,32 @@ Partial Module modMain
         destinationPath = cmdDest.ExecuteScalar & "\Images\"
 
         strSQL = "SELECT * FROM [Real Property_DOCS.TXT]"
-        cmdPipeline.CommandText = strSQL
-        da.SelectCommand = cmdPipeline
+        cmdSrc.CommandText = strSQL
+        da.SelectCommand = cmdSrc
         ' The table is filled only to get a row count for the status display. The rows are then
         ' read again through the reader.
         da.Fill(dtDocs)
-        Dim total As Integer = dtDocs.Rows.Count
-        Dim status As Status = New Status(total)
+        Dim status As Status = New Status(dtDocs.Rows.Count)
 
         iCount = 0
-        drPipeline = cmdPipeline.ExecuteReader
-        While drPipeline.Read
+        drSrc = cmdSrc.ExecuteReader
+        While drSrc.Read
             status.incrementCount()
 
             ' Only flags that begin with an uppercase "Y" are processed. "Yes" qualifies, but "y"
             ' or an empty flag is skipped.
-            Dim imageExistsFlag As String = GetDataField(drPipeline, imageExistsField)
+            Dim imageExistsFlag As String = GetDataField(drSrc, imageExistsField)
 
             ' ignore entry if image exists flag is not Y
             If imageExistsFlag.StartsWith("Y") Then
-                status.UpdateStatus("Converting Imgs Doc " & FixDocumentNumbers(GetDataField(drPipeline, ("DocNumber"))), False)
+                status.UpdateStatus("Converting Imgs Doc " & FixDocumentNumbers(GetDataField(drSrc, sDocNumberField)), False)
                 ' create pages for each doc. Each page is in its own record
-                ProcessImages(drPipeline, conDest, cmdDest, logs)
+                ProcessImages(drSrc, conDest, cmdDest, logs)
             End If
         End While
 
-        drPipeline.Close()
-        cmdPipeline.Dispose()
+        drSrc.Close()
+        cmdSrc.Dispose()
         cmdDest.Dispose()
     End Sub
 
@@ -377,26 +376,26 @@ Partial Module modMain
     ''' </summary>
     Public Sub ProcessImages(ByVal odbcDataReader As OdbcDataReader, ByVal conDest As SqlClient.SqlConnection, ByVal cmdDest As SqlClient.SqlCommand, ByVal logs As List(Of ConversionLog))
         Dim docID As Integer
-        Dim DocumentNumber As String = String.Empty
+        Dim strSQL As String = String.Empty
         Dim log = New ConversionLog()
         Dim validator As New ImagesValidator()
         Dim images As New List(Of ConversionStorage.Domain.Image)
         Dim ConvDocNum As String = ""
         Dim RecordDate As Date
         Dim ImageFilename As String
-        Dim PageNumber As Integer
+        Dim pageCount As Integer
         Dim NumberOfPages As String
         Try
             Dim DocImageFilename = GetDataField(odbcDataReader, docImageLinkField)
             docID = GetKeyId(conDest, DocImageFilename)
 
-            DocumentNumber = "SELECT DepartmentID FROM Documents WHERE DocID = " & docID
-            cmdDest.CommandText = DocumentNumber
+            strSQL = "SELECT DepartmentID FROM Documents WHERE DocID = " & docID
+            cmdDest.CommandText = strSQL
             ' When the query returns no row or NULL, the concatenation yields "" and Val gives a
             ' department ID of 0.
             Dim departmentID As Int32 = Val(cmdDest.ExecuteScalar & "")
 
-            Dim NewDocNum As String = GetDeptName(conDest, departmentID)
+            Dim deptName As String = GetDeptName(conDest, departmentID)
             ConvDocNum = GetDocNumber(conDest, docID, departmentID)
 
             ' The log fields and the document ID are set only when a converted document number was
@@ -417,22 +416,22 @@ Partial Module modMain
             Dim DocTypeFolder As String = DocImageFilename.Substring(0, 4)
 
             ' Example: with a folder of "ABCD", this gives imageSourcePath & "\ABCD\".
-            Dim ImageSourcePathTest As String = imageSourcePath & "\" & DocTypeFolder & "\"
-            PageNumber = 0
+            Dim docTypeSourcePath As String = imageSourcePath & "\" & DocTypeFolder & "\"
+            pageCount = 0
             NumberOfPages = ""
             ' The NumPages value from the source record counts as the page total whenever it
             ' parses to more than zero. Otherwise the number of pages found on disk is used below.
-            If Not String.IsNullOrEmpty("NumPages") Then
-                NumberOfPages = GetDataField(odbcDataReader, "NumPages")
-                PageNumber = Val(NumberOfPages & "")
+            If Not String.IsNullOrEmpty(sImagePageField) Then
+                NumberOfPages = GetDataField(odbcDataReader, sImagePageField)
+                pageCount = Val(NumberOfPages & "")
             End If
 
             RecordDate = GetRecordDate(conDest, docID)
             ' In the format string, "\\" produces a literal backslash. The result is department
             ' name\four-digit year\abbreviated month name for the current culture\two-digit day.
-            Dim RealPropertyFolder As String = NewDocNum & "\" & Format(RecordDate, "yyyy\\MMM\\dd")
+            Dim relativeFolder As String = deptName & "\" & Format(RecordDate, "yyyy\\MMM\\dd")
 
-            validator.setRelativePath(RealPropertyFolder)
+            validator.setRelativePath(relativeFolder)
 
             Dim intCounter As Integer = 1  ' Used to identify which page is being processed
 
@@ -441,7 +440,7 @@ Partial Module modMain
             ImageFilename = DocImageFilename & "_" & intCounter.ToString.PadLeft(4, "0") & ".TIF"
 
             ' If the first page is missing, log it
-            If intCounter = 1 And Not File.Exists(ImageSourcePathTest & ImageFilename) Then
+            If intCounter = 1 And Not File.Exists(docTypeSourcePath & ImageFilename) Then
                 Dim Log_File_Missing = New ConversionLog With {
                     .DocNumber = ConvDocNum,
                     .DocID = docID,
@@ -459,23 +458,23 @@ Partial Module modMain
 
             ' Pages are probed in order from _0001. The loop stops at the first missing number, so
             ' any pages after a gap are never copied or registered.
-            While File.Exists(ImageSourcePathTest & ImageFilename)
+            While File.Exists(docTypeSourcePath & ImageFilename)
 
                 validator.setDocID(docID)
                 validator.setPageNumber(intCounter)
                 ' The target name is built from the converted document number instead of the
                 ' source name. Example: page 3 becomes ConvDocNum & "-0003.tif".
                 validator.setFileName(ConvDocNum & "-" & intCounter.ToString.PadLeft(4, "0") & ".tif")
-                validator.setRelativePath(RealPropertyFolder)
+                validator.setRelativePath(relativeFolder)
 
-                Dim image = New ConversionStorage.Domain.Image()
+                Dim image As ConversionStorage.Domain.Image
                 image = validator.Validate()
 
                 ' copy/move file from specified source dir to \Department\YYYY\MMM\dd
                 If Not IsNothing(image) Then
                     ' When Validate returns Nothing, the page is skipped but the counter still
                     ' advances.
-                    SetAndMoveImages(image, ImageSourcePathTest & ImageFilename, destinationPath & RealPropertyFolder, conDest)
+                    SetAndMoveImages(image, docTypeSourcePath & ImageFilename, destinationPath & relativeFolder, conDest)
                 End If
                 intCounter += 1
                 ImageFilename = DocImageFilename & "_" & intCounter.ToString.PadLeft(4, "0") & ".TIF"
@@ -484,8 +483,8 @@ Partial Module modMain
             ' of pages found. Example: _0001 to _0003 exist, the loop exits at 4, and this yields
             ' 3.
             intCounter -= 1
-            If PageNumber > 0 Then
-                validator.setPageNumber(PageNumber)
+            If pageCount > 0 Then
+                validator.setPageNumber(pageCount)
             ElseIf intCounter > 0 Then
                 validator.setPageNumber(intCounter)
             End If
@@ -518,9 +517,7 @@ Partial Module modMain
     ''' when no row exists yet for that document and page.
     ''' </summary>
     Public Sub SetAndMoveImages(ByVal img As ConversionStorage.Domain.Image, ByVal sourceFile As String, ByVal dest As String, ByVal con As SqlClient.SqlConnection)
-        Dim ImageFilename As String = img.FileName
         Dim DocumentID As Integer = img.DocID
-        Dim RelativePath As String = img.RelativePath
         Dim PageNumber As Integer = img.PageNumber
 
         Dim FileName As String = img.FileName
