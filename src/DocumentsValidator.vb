@@ -63,11 +63,11 @@ Public Class DocumentsValidator
 
     Public Sub setDocNumber(ByVal DocNum As String)
 
-        Dim strlength As Integer = 20
+        Dim maxLength As Integer = 20
         ' A null value throws NullReferenceException on Length. An empty string fails the
         ' 1-character minimum. The value is stored as given, without cleaning.
-        If DocNum.Length < 1 Or DocNum.Length > strlength Then
-            Throw New ArgumentOutOfRangeException("DocNumber", "Docnumber must be between 1 and " & strlength & " characters")
+        If DocNum.Length < 1 Or DocNum.Length > maxLength Then
+            Throw New ArgumentOutOfRangeException("DocNumber", "Docnumber must be between 1 and " & maxLength & " characters")
         End If
 
         sDocNumber = DocNum

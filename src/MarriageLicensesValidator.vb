@@ -52,7 +52,7 @@ Public Class MarriageLicensesValidator
 
     Private sResidenceZip As String = String.Empty
 
-    Private iHadCounceling As Boolean = False
+    Private bHadCounseling As Boolean = False
     Private dtIssueDate As Nullable(Of Date) = Nothing
     Private sMarriageLocation As String = String.Empty
     Private dtRecordedDate As Nullable(Of Date) = Nothing
@@ -229,14 +229,14 @@ Public Class MarriageLicensesValidator
     ''' loses its time of day. For example, 3/4/2001 14:30 becomes 3/4/2001 00:00 before parsing
     ''' with sDateFormat.
     ''' </summary>
-    Public Sub setReturnedDate(ByVal sReturnDate As Date, ByVal sDateFormat As String, ByVal defaultDate As String, ByVal logMessage As Boolean, Optional ByRef logs As List(Of ConversionLog) = Nothing, Optional ByVal logTemplate As ConversionLog = Nothing)
-        If Not IsNothing(sReturnDate) Then
-            If Not (IsDate(sReturnDate) AndAlso sReturnDate >= "1/1/1753") Then
+    Public Sub setReturnedDate(ByVal inputReturnedDate As Date, ByVal sDateFormat As String, ByVal defaultDate As String, ByVal logMessage As Boolean, Optional ByRef logs As List(Of ConversionLog) = Nothing, Optional ByVal logTemplate As ConversionLog = Nothing)
+        If Not IsNothing(inputReturnedDate) Then
+            If Not (IsDate(inputReturnedDate) AndAlso inputReturnedDate >= "1/1/1753") Then
                 Throw New ArgumentOutOfRangeException("ReturnDate", "Invalid Return date")
             End If
             ' ParseDateTime receives Nothing in the fifth argument position, and the field name
             ' "DateReturned" is used for its messages.
-            dtReturnedDate = ParseDateTime(DateValue(sReturnDate), sDateFormat, "DateReturned", logMessage, Nothing, logs, logTemplate)
+            dtReturnedDate = ParseDateTime(DateValue(inputReturnedDate), sDateFormat, "DateReturned", logMessage, Nothing, logs, logTemplate)
         End If
     End Sub
 
@@ -287,7 +287,7 @@ Public Class MarriageLicensesValidator
     ''' </summary>
     Public Sub setHadCounceling(ByVal value As Boolean)
         If value = True Then
-            iHadCounceling = True
+            bHadCounseling = True
         End If
     End Sub
 
@@ -312,12 +312,12 @@ Public Class MarriageLicensesValidator
         End If
 
     End Sub
-    Public Sub setRecordedDate(ByVal sRecDate As Date, ByVal sDateFormat As String, ByVal defaultDate As String, ByVal logMessage As Boolean, Optional ByRef logs As List(Of ConversionLog) = Nothing, Optional ByVal logTemplate As ConversionLog = Nothing)
-        If Not IsNothing(sRecDate) Then
-            If Not (IsDate(sRecDate) AndAlso sRecDate >= "1/1/1753") Then
+    Public Sub setRecordedDate(ByVal inputRecordedDate As Date, ByVal sDateFormat As String, ByVal defaultDate As String, ByVal logMessage As Boolean, Optional ByRef logs As List(Of ConversionLog) = Nothing, Optional ByVal logTemplate As ConversionLog = Nothing)
+        If Not IsNothing(inputRecordedDate) Then
+            If Not (IsDate(inputRecordedDate) AndAlso inputRecordedDate >= "1/1/1753") Then
                 Throw New ArgumentOutOfRangeException("RecordedDate", "Invalid Recorded date")
             End If
-            dtRecordedDate = sRecDate
+            dtRecordedDate = inputRecordedDate
         End If
     End Sub
 
@@ -423,7 +423,7 @@ Public Class MarriageLicensesValidator
                                      .IssuedBy = iIssuedBy, .IssuedByTitle = sIssuedByTitle, .IssuedByCounty = sIssuedByCounty, .CeremonyType = sMarrigeType, .AreApplicantsRelated = bAreApplicantsRelated,
                                      .MaritalStatus = sMaritalStatus, .HowRelated = sHowRelated, .CeremonyCity = sCeremonyCity, .CeremonyCounty = sCeremonyCounty, .CeremonyState = iCeremonyState, .ReturnedDate = dtReturnedDate, .ReturnedBy = iReturnedBy,
                                      .ReturnedByTitle = sReturnedByTitle, .ResidenceStreet = sResidenceStreet, .ResidenceCity = sResidenceCity, .ResidenceState = iResidenceState,
-                                     .ResidenceZip = sResidenceZip, .HadCounciling = iHadCounceling, .IssueDate = dtIssueDate, .MarriageLocation = sMarriageLocation, .RecordedDate = dtRecordedDate,
+                                     .ResidenceZip = sResidenceZip, .HadCounciling = bHadCounseling, .IssueDate = dtIssueDate, .MarriageLocation = sMarriageLocation, .RecordedDate = dtRecordedDate,
                                      .RecordedBy = iRecordedBy, .RecordeByTitle = sRecordedByTitle, .FiveDayWaiver = bFiveDayWaiver, .ThreeDayWaiver = bThreeDayWaiver, .CeremonyPerformedBy = sCeremonyPerformedBy,
                                      .MailToStreet = sMailToStreet, .MailToCity = sMailToCity, .MailToState = iMailToState, .MailToZip = sMailToZip, .IsResident = bIsResident, .MOMSApplicationID = sMOMSApplicationID,
                                      .MasterControlNumber = sMasterControlNumber, .ContactEmailAddress = sContactEmailAddress}

@@ -112,9 +112,9 @@ Public Class MarriagePartyParentsValidator
     ''' <summary>
     ''' The value is stored exactly as given, so a 0 is kept as 0.
     ''' </summary>
-    Public Sub setPOB(ByVal iState As Integer, ByVal con As SqlConnection, Optional ByRef logs As List(Of ConversionLog) = Nothing, Optional ByVal logTemplate As ConversionLog = Nothing)
-        If Not IsNothing(iState) Then
-            POB = iState
+    Public Sub setPOB(ByVal iPOB As Integer, ByVal con As SqlConnection, Optional ByRef logs As List(Of ConversionLog) = Nothing, Optional ByVal logTemplate As ConversionLog = Nothing)
+        If Not IsNothing(iPOB) Then
+            POB = iPOB
         Else
             POB = 0
         End If

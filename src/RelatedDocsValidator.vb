@@ -106,8 +106,8 @@ Public Class RelatedDocsValidator
     ''' </summary>
     Public Function Validate() As RelatedDocument
         If iDocID > 0 Then
-            Dim relDocs = New RelatedDocument() With {.DocID = iDocID, .RelatedDocID = iRelatedDocID, .RelatedDocNumber = sRelatedDocNumber, .RelatedBook = sRelatedBook, .RelatedPage = sRelatedPage}
-            Return relDocs
+            Dim relatedDoc = New RelatedDocument() With {.DocID = iDocID, .RelatedDocID = iRelatedDocID, .RelatedDocNumber = sRelatedDocNumber, .RelatedBook = sRelatedBook, .RelatedPage = sRelatedPage}
+            Return relatedDoc
         Else
             Return Nothing
         End If

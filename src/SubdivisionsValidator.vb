@@ -150,10 +150,10 @@ Public Class SubdivisionsValidator
     ''' The catch rethrows unchanged, so any exception reaches the caller as it is.
     ''' </summary>
     Public Function Validate() As Subdivision
-        Dim sub1 As Subdivision
+        Dim subdivision As Subdivision
         Try
-            sub1 = New Subdivision() With {.Name = sSubdivisionName, .Code = sSubCode, .Description = sDescription, .CityID = iCityID}
-            Return sub1
+            subdivision = New Subdivision() With {.Name = sSubdivisionName, .Code = sSubCode, .Description = sDescription, .CityID = iCityID}
+            Return subdivision
         Catch ex As ArgumentOutOfRangeException
             Throw
         End Try
