@@ -50,7 +50,7 @@ Partial Module modMain
     ''' </summary>
     Private Const realPropertyDocumentTable As String = "[Real Property_DOCS.TXT]"
     Private Const realPropertyMailBackTable As String = "[Real Property_MBKS.TXT]"
-    Private Const realProprtyPartiesTable As String = "[Real Property_NAMS.TXT]"
+    Private Const realPropertyPartiesTable As String = "[Real Property_NAMS.TXT]"
     Private Const realPropertyLegalTable As String = "[Real Property_PRPG.TXT]"
     Private Const marriageLicensesDocumentTable As String = "[Marriages_DOCS.TXT]"
     Private Const marriageLicensesPartyTable As String = "[Marriages_NAMS.TXT]"
@@ -74,7 +74,7 @@ Partial Module modMain
     ''' Points at the same file as realPropertyDocumentTable, so image details are read from the
     ''' real property document rows.
     ''' </summary>
-    Private Const readPropertyImagesTable As String = "[Real Property_DOCS.TXT]"
+    Private Const realPropertyImagesTable As String = "[Real Property_DOCS.TXT]"
 
     Private Const militaryDischargeTable As String = ""
     Private Const titlesTable As String = ""
